@@ -1,0 +1,19 @@
+using System.Net;
+using System.Security.Cryptography.X509Certificates;
+
+namespace ValteMex.VIM.VMware.Util.SSLPolicy
+{
+    public class TrustAllCertificatePolicy : System.Net.ICertificatePolicy
+    {
+        public TrustAllCertificatePolicy()
+        {}
+        
+        public bool CheckValidationResult(
+             ServicePoint sp, X509Certificate cert, WebRequest req, int problem)
+        {
+            // Always accept
+            return true;
+
+        }
+    }
+}

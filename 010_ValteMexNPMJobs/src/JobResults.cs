@@ -1,0 +1,11 @@
+namespace ValteMex.NPM.Jobs {
+  /// <summary>
+  /// Base type with no members of its own.
+  /// </summary>
+  public abstract class JobResults
+  {
+    protected JobResults()
+    {
+    }
+  }
+}
