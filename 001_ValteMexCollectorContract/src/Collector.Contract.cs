@@ -24,7 +24,7 @@ namespace ValteMex.Collector.Contract
 	/// <summary>
 	/// Provides a framework for collector result providers.
 	/// </summary>
-	public abstract class BaseResultProvider : System.MarshalByRefObject, ValteMex.Collector.Contract.IPlugin, ValteMex.JobEngine.Plugin.Contract.Service.IService
+	public abstract class BaseResultProvider : System.MarshalByRefObject, ValteMex.Collector.Contract.IPlugin, ValteMex.Collector.Contract.IService
 	{
 		private readonly string additionalIdentification;
         public bool ThrowExceptions { get; set; }

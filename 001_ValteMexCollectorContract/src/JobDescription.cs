@@ -94,7 +94,7 @@ namespace ValteMex.Collector.Contract
         /// <summary>
         /// Credential under which this job will run
         /// </summary>
-        [DataMember(Name = "JobCredential", IsRequired = false)]
+        [DataMember(Name = "Credential", IsRequired = false)]
         public CredentialBase Credential { get; set; }
 
         /// <summary>

@@ -1,6 +1,5 @@
 using System;
 using System.Xml.Serialization;
-using ValteMex.JobEngine.Contract;
 
 namespace ValteMex.Collector.Contract
 {

@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using ValteMex.JobEngine.Contract;
 
 namespace ValteMex.Collector.Contract
 {

@@ -1,0 +1,38 @@
+using System;
+using System.Linq;
+
+namespace ValteMex.Example
+{
+	/// <summary>
+	/// The example program: each subcommand does a host's part for one library or plug-in and prints the result.
+	/// </summary>
+	public static class Program
+	{
+		public static int Main(string[] args)
+		{
+			if (args.Length == 0)
+				return Usage();
+			var rest = args.Skip(1).ToArray();
+			try
+			{
+				switch (args[0])
+				{
+					case "subnets": return CollectorAndTopologyCommands.Subnets(rest);
+					case "propertybag": return CollectorAndTopologyCommands.PropertyBagXml(rest);
+					default: return Usage();
+				}
+			}
+			catch (Exception ex)
+			{
+				Console.Error.WriteLine("error: " + ex.Message);
+				return 1;
+			}
+		}
+
+		private static int Usage()
+		{
+			Console.Error.WriteLine("usage: ValteMex.Example.exe <subcommand> [arguments]; see README.md");
+			return 2;
+		}
+	}
+}
