@@ -1,0 +1,9 @@
+namespace ValteMex.Orion.Core.Models.Credentials
+{
+	public enum SNMPv3AuthType
+	{
+		No,
+		MD5,
+		SHA1
+	}
+}
