@@ -19,6 +19,8 @@ namespace ValteMex.Example
 				{
 					case "subnets": return CollectorAndTopologyCommands.Subnets(rest);
 					case "propertybag": return CollectorAndTopologyCommands.PropertyBagXml(rest);
+					case "hyperv-poll": return HyperVCommands.Poll(rest);
+					case "hyperv-inventory": return HyperVCommands.Inventory(rest);
 					default: return Usage();
 				}
 			}
