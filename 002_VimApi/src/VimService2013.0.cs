@@ -3,7 +3,6 @@ namespace VimApi {
     [System.CodeDom.Compiler.GeneratedCodeAttribute("wsdl", "4.0.30319.33440")]
     [System.Diagnostics.DebuggerStepThroughAttribute()]
     [System.ComponentModel.DesignerCategoryAttribute("code")]
-    [System.Xml.Serialization.XmlSerializerAssemblyAttribute(AssemblyName = "VimService2013.XmlSerializers")]
     [System.Web.Services.WebServiceBindingAttribute(Name = "VimBinding", Namespace = "urn:vim25")]
     public partial class VimService : System.Web.Services.Protocols.SoapHttpClientProtocol {
 

@@ -63,7 +63,7 @@ namespace ValteMex.VIM.Contract
                 catch (Exception ex)
                 {
                     // Lookup errors are logged and the default configuration name is kept.
-                    log.ErrorFormat(String.Format("Can't find configuration file '{0}'", configFileName), ex);
+                    log.Error(String.Format("Can't find configuration file '{0}'", configFileName), ex);
                 }
             }
             return configName;

@@ -53,7 +53,7 @@ namespace ValteMex.VIM.Contract
                 // A property whose type a counter collection can be assigned to is requested as
                 // "name.all", any other as "name.one"; for example "cpu.usage" becomes
                 // "cpu.usage.all" or "cpu.usage.one".
-                if (info.PropertyType.IsAssignableFrom(typeof (VMWarePerformanceCounterValueCollection)))
+                if (info.PropertyType.IsAssignableFrom(typeof (VMwarePerformanceCounterValueCollection)))
                 {
                     counter = string.Format("{0}.all", attr.PropName);
                 }

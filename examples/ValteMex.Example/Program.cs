@@ -19,6 +19,8 @@ namespace ValteMex.Example
 				{
 					case "subnets": return CollectorAndTopologyCommands.Subnets(rest);
 					case "propertybag": return CollectorAndTopologyCommands.PropertyBagXml(rest);
+					case "vmware-connect": return VMwareCommands.Connect(rest);
+					case "vim-credentials": return VMwareCommands.Credentials(rest);
 					default: return Usage();
 				}
 			}

@@ -12,3 +12,8 @@ CREATE TABLE WebSettings (SettingName TEXT PRIMARY KEY, SettingValue TEXT);
 CREATE TABLE AlertStatus (AlertDefID TEXT COLLATE NOCASE, ActiveObject TEXT, Notes TEXT);
 CREATE TABLE ModuleAlertsMap (ObjectType TEXT PRIMARY KEY COLLATE NOCASE, NetObjectPrefix TEXT, TableName TEXT, IDField TEXT);
 CREATE TABLE Events (EventID INTEGER PRIMARY KEY AUTOINCREMENT, EventTime TEXT, EventType INTEGER, Message TEXT);
+
+-- shared credential store and licence source (stubs/OrionServer)
+CREATE TABLE Credential (ID INTEGER PRIMARY KEY AUTOINCREMENT, Name TEXT, Description TEXT, CredentialType TEXT,
+  CredentialOwner TEXT, Username TEXT, Password TEXT);
+CREATE TABLE ModuleExtensions (ModuleName TEXT PRIMARY KEY);

@@ -1,8 +1,6 @@
 using ValteMex.VIM.Contract;
 
 using ValteMex.VIM.Common;
-using ValteMex.VIM.Common.Logging;
-using ValteMex.VIM.Common.Normalization;
 using ValteMex.VIM.Common.VMWareAPI;
 
 namespace ValteMex.VIM.VMware.Util.VMwareEntities

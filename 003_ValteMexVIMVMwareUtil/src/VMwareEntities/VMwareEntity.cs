@@ -82,7 +82,7 @@ namespace ValteMex.VIM.VMware.Util.VMwareEntities
         /// API version: 2.5
         /// Performance counter sample: cpu.usagemhz.average
         /// </remarks>
-        [PropertyName("clusterServices.effectivecpu.average", isPerfCounter: true)]
+        [PropertyName("clusterServices.effectivecpu.average", perfCnt: true)]
         public VMwarePerformanceCounterValue EffectiveCpu { get; set; }
 
         /// <summary>
@@ -92,7 +92,7 @@ namespace ValteMex.VIM.VMware.Util.VMwareEntities
         /// API version: 2.5
         /// Performance counter sample: mem.consumed.average
         /// </remarks>
-        [PropertyName("clusterServices.effectivemem.average", isPerfCounter: true)]
+        [PropertyName("clusterServices.effectivemem.average", perfCnt: true)]
         public VMwarePerformanceCounterValue EffectiveMemory { get; set; }
 
         // DRS configuration
@@ -164,31 +164,31 @@ namespace ValteMex.VIM.VMware.Util.VMwareEntities
         /// <summary>
         /// Cpu usage in MHz (maps to cpu.usagemhz.average performance counter)
         /// </summary>
-        [PropertyName("cpu.usagemhz.average", true, VmwareApiVersion.Vim40)]
+        [PropertyName("cpu.usagemhz.average", true, VmwareApiVersion.Version40)]
         public VMwarePerformanceCounterValue CpuUsageMhz { get; set; }
 
         /// <summary>
         /// Cpu load (maps to cpu.usage.average performance counter)
         /// </summary>
-        [PropertyName("cpu.usage.average", true, VmwareApiVersion.Vim40)]
+        [PropertyName("cpu.usage.average", true, VmwareApiVersion.Version40)]
         public VMwarePerformanceCounterValue CpuLoad { get; set; }
 
         /// <summary>
         /// Consumed memory in KB (maps to mem.consumed.average performance counter)
         /// </summary>
-        [PropertyName("mem.consumed.average", true, VmwareApiVersion.Vim40)]
+        [PropertyName("mem.consumed.average", true, VmwareApiVersion.Version40)]
         public VMwarePerformanceCounterValue MemConsumedKB { get; set; }
 
         /// <summary>
         /// Memory overhead in KB (maps to mem.overhead.average performance counter)
         /// </summary>
-        [PropertyName("mem.overhead.average", true, VmwareApiVersion.Vim40)]
+        [PropertyName("mem.overhead.average", true, VmwareApiVersion.Version40)]
         public VMwarePerformanceCounterValue MemOverheadKB { get; set; }
 
         /// <summary>
         /// Total memory in MB (maps to mem.totalmb.average performance counter)
         /// </summary>
-        [PropertyName("mem.totalmb.average", true, VmwareApiVersion.Vim40)]
+        [PropertyName("mem.totalmb.average", true, VmwareApiVersion.Version40)]
         public VMwarePerformanceCounterValue MemTotalMB { get; set; }
 
         #endregion

@@ -3,6 +3,7 @@ using System.Net;
 using ValteMex.VIM.Common.Models;
 using ValteMex.Logging;
 using VimApi;
+using AboutInfo = ValteMex.VIM.Common.Models.AboutInfo;
 
 namespace ValteMex.VIM.VMware.Util.VMwareService
 {
