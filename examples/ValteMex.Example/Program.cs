@@ -21,6 +21,8 @@ namespace ValteMex.Example
 					case "propertybag": return CollectorAndTopologyCommands.PropertyBagXml(rest);
 					case "hyperv-poll": return HyperVCommands.Poll(rest);
 					case "hyperv-inventory": return HyperVCommands.Inventory(rest);
+					case "vmware-connect": return VMwareCommands.Connect(rest);
+					case "vim-credentials": return VMwareCommands.Credentials(rest);
 					default: return Usage();
 				}
 			}
