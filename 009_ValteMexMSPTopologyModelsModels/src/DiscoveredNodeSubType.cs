@@ -15,6 +15,7 @@ namespace ValteMex.MSP.Topology.Models.Models
         [EnumMember]
         ICMP,
         [EnumMember]
-        WMI
+        WMI,
+        [EnumMember] Agent, [EnumMember] Server, [EnumMember] VirtualInterface, [EnumMember] Workstation, [EnumMember] Other
     }
 }

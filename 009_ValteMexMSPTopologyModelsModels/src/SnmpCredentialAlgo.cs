@@ -21,6 +21,7 @@ namespace ValteMex.MSP.Topology.Models.Models
         AES192,
 
         [EnumMember(Value = "aes256")]
-        AES256
+        AES256,
+        Des = DES, Aes128 = AES128, Aes192 = AES192, Aes256 = AES256
     }
 }

@@ -13,6 +13,7 @@ namespace ValteMex.MSP.Topology.Models.Models
         [EnumMember(Value = "md5")]
         MD5,
         [EnumMember(Value = "sha1")]
-        SHA1
+        SHA1,
+        NoAuth = None, Md5 = MD5, Sha1 = SHA1
     }
 }

@@ -1,6 +1,7 @@
 using System.Linq;
 using System.Net;
 using ValteMex.JobEngine;
+using ValteMex.Collector.Contract;
 using ValteMex.MSP.Topology.Models.Models;
 using ValteMex.NTM.BusinessLayer.Jobs;
 using ValteMex.Orion.Common;
@@ -92,7 +93,7 @@ namespace ValteMex.MSP.Topology.Adapter.Driver
                     JobNamespace = "ValteMex.NTM.BusinessLayer.Jobs",
                     JobDetailConfiguration = config,
                     ResultTTL = System.TimeSpan.FromMinutes(10),
-                    TargetNode = new HostAddress("127.0.0.1", AddressType.IPv4)
+                    TargetNode = new HostAddress("127.0.0.1", AddressType.IPV4)
                 };
                 
                 return desc;

@@ -9,7 +9,7 @@ using ValteMex.MSP.Topology.Adapter.Utility;
 using ValteMex.MSP.Topology.Models.Models;
 using ValteMex.NTM.BusinessLayer.Models;
 using ValteMex.NTM.Data.Credentials;
-using ValteMex.NTM.Discovery.Models;
+using ValteMex.Orion.Topology.Common.Discovery.Models;
 using ValteMex.NTM.Pollers;
 using ValteMex.NTM.Pollers.Planning;
 using ValteMex.Orion.Core.Models.Credentials;

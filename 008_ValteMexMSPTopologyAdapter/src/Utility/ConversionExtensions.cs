@@ -2,8 +2,9 @@ using System.Linq;
 using ValteMex.MSP.Topology.Adapter.Driver;
 using ValteMex.MSP.Topology.Models.Models;
 using ValteMex.NTM.Common.Enums;
+using ValteMex.Orion.Core.Common.Models;
 using ValteMex.NTM.Data.Models.Discovery;
-using ValteMex.NTM.Data.Models.Topology;
+using ValteMex.Orion.Topology.Common.Models;
 using ValteMex.Orion.Core.Models.Credentials;
 
 namespace ValteMex.MSP.Topology.Adapter.Utility
@@ -62,7 +63,7 @@ namespace ValteMex.MSP.Topology.Adapter.Utility
             };
         }
 
-        public static DiscoveredConnection Export(this TopologyDataEntry entry)
+        public static DiscoveredConnection Export(this TopologyConnection entry)
         {
             var cross = new DiscoveredConnection
             {

@@ -1,3 +1,4 @@
+using System;
 using System.Collections.Generic;
 using System.Configuration;
 using System.IO;
@@ -62,9 +63,9 @@ namespace ValteMex.MSP.Topology.Adapter.Utility
             {
                 if (ConfigurationManager.AppSettings[kvp.Key] == null)
                 {
-                    // This writes to the in-memory settings collection only, so it never touches
-                    // the config file on disk.
-                    ConfigurationManager.AppSettings[kvp.Key] = kvp.Value;
+                    // The runtime appSettings collection is read-only, so the default goes into the
+                    // AppDomain's data, in memory only, where the engine reads it after app.config.
+                    AppDomain.CurrentDomain.SetData(kvp.Key, kvp.Value);
                 }
             }
         }
@@ -85,8 +86,8 @@ namespace ValteMex.MSP.Topology.Adapter.Utility
 
             EnsureDefaultAppSettings();
             
-            ConfigurationManager.AppSettings["MapfilesStorage"] = location;
-            ConfigurationManager.AppSettings["DBScriptLocation"] = create;
+            AppDomain.CurrentDomain.SetData("MapfilesStorage", location);
+            AppDomain.CurrentDomain.SetData("DBScriptLocation", create);
             PokeConfigValue("RoleConfigFilePath", roles);
 
             if (!Directory.Exists(location))
@@ -111,9 +112,7 @@ namespace ValteMex.MSP.Topology.Adapter.Utility
                 WriteResource("Calculation.cfg", calculation);
             }
             
-            // _prepared is set back to false here, so the early return above is never taken and
-            // every call does the full preparation again.
-            _prepared = false;
+            _prepared = true;
         }
     }
 }

@@ -1,0 +1,10 @@
+using System.Collections.Generic;
+using ValteMex.NTM.Data.Models.Discovery;
+
+namespace ValteMex.NTM.Data.DAL.Discovery.Contracts
+{
+    public interface IDiscoveredInterfacesDataAccessor
+    {
+        IEnumerable<StoredDiscoveredInterface> GetAllInterfaces();
+    }
+}
