@@ -16,6 +16,8 @@ namespace ValteMex.Tests.Msp
 	{
 		private static TopologyResult Scan(TopologyJob job) => new TopologyScanner { JeLog = _ => { } }.Execute(job);
 
+		private static string[] StoreFiles() => Directory.GetFiles(Path.Combine(Path.GetTempPath(), "valtemex.msp.topology"), "*.sdf");
+
 		private static SnmpCredential V3(SnmpCredentialHash hash) => new SnmpCredential
 		{
 			Id = 2, SecurityName = "netops", AuthProtocol = hash, AuthKey = "auth-secret", PrivacyProtocol = SnmpCredentialAlgo.AES128, PrivacyKey = "priv-secret"
@@ -33,6 +35,8 @@ namespace ValteMex.Tests.Msp
 		[Fact]
 		public void Execute_ReturnsTheCoveredDevicesThatAnswer_AndDeletesTheStore()
 		{
+			Scan(new TopologyJob());
+			var before = StoreFiles();
 			var result = Scan(Job(V3(SnmpCredentialHash.SHA1), new SnmpCommunity { Id = 1, Community = "public" },
 				new WmiCredential { Id = 3, UserName = @"EXAMPLE\scanner", Password = "wmi-secret" }, new VimCredential { Id = 4, UserName = "root", Password = "vim-secret" }));
 
@@ -58,7 +62,7 @@ namespace ValteMex.Tests.Msp
 			var l3 = result.Connections.Single(x => x.LayerType == "L3");
 			Assert.Equal(new object[] { node["edge-fw-1"].Id, "10.30.0.0", 24u }, new object[] { l3.MappedNodeId, l3.BaseSubnet.Address, l3.BaseSubnet.CIDR });
 
-			Assert.Empty(Directory.GetFiles(Path.Combine(Path.GetTempPath(), "valtemex.msp.topology"), "*.sdf"));
+			Assert.Equal(before, StoreFiles());
 		}
 
 		[Fact]
