@@ -23,6 +23,7 @@ namespace ValteMex.Example
 					case "hyperv-inventory": return HyperVCommands.Inventory(rest);
 					case "vmware-connect": return VMwareCommands.Connect(rest);
 					case "vim-credentials": return VMwareCommands.Credentials(rest);
+					case "topology": return TopologyCommands.Topology(rest);
 					default: return Usage();
 				}
 			}
