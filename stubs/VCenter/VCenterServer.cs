@@ -255,7 +255,7 @@ namespace ValteMex.Stubs.VCenter
             lock (sessions)
                 sessions[key] = userName;
             // Not Secure: the stand-in speaks plain http and the client must send the cookie back.
-            context.Response.AppendHeader("Set-Cookie", string.Format("{0}=\"{1}\"; Path=/; HttpOnly", SessionCookie, key));
+            context.Response.AppendHeader("Set-Cookie", string.Format("{0}={1}; Path=/; HttpOnly", SessionCookie, key));
             return new object[]
             {
                 new XElement(Vim + "key", key),

@@ -1,0 +1,134 @@
+using System;
+using System.ComponentModel;
+using System.Reflection;
+using System.Web.Services.Protocols;
+using ValteMex.VIM.Common.Models;
+using ValteMex.VIM.Contract;
+using ValteMex.VIM.VMware.Util;
+using ValteMex.VIM.VMware.Util.VMwareService;
+using Xunit;
+
+namespace ValteMex.Tests.VMware
+{
+	public class ConnectionTests
+	{
+		private static object Field(object target, string name)
+		{
+			return target.GetType().GetField(name, BindingFlags.Instance | BindingFlags.NonPublic).GetValue(target);
+		}
+
+		[Fact]
+		public void VimServiceConstructsAndTakesCompletionHandlers()
+		{
+			using (var service = new VimApi.VimService())
+			{
+				int calls = 0;
+				VimApi.RebootGuestCompletedEventHandler plain = (s, e) => calls++;
+				VimApi.HostRemoveVFlashResourceCompletedEventHandler stored = (s, e) => calls++;
+				VimApi.ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompletedEventHandler swapped = (s, e) => calls++;
+				service.RebootGuestCompleted += plain;
+				service.HostRemoveVFlashResourceCompleted += stored;
+				service.ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompleted += swapped;
+				service.ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompleted += swapped;
+
+				((Delegate)Field(service, "HostRemoveVFlashResourceCompletedEvent")).DynamicInvoke(service, new AsyncCompletedEventArgs(null, false, null));
+				Assert.Equal(1, calls);
+				Assert.Equal(2, ((Delegate)Field(service, "vb")).GetInvocationList().Length);
+
+				service.ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompleted -= swapped;
+				Assert.Single(((Delegate)Field(service, "vb")).GetInvocationList());
+				service.ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompleted -= swapped;
+				service.HostRemoveVFlashResourceCompleted -= stored;
+				service.RebootGuestCompleted -= plain;
+				Assert.Null(Field(service, "vb"));
+				Assert.Null(Field(service, "HostRemoveVFlashResourceCompletedEvent"));
+				Assert.Null(Field(service, "RebootGuestCompleted"));
+			}
+		}
+
+		[Fact]
+		public void Vim25ConnectionLogsInToEsxAndSharesItsSession()
+		{
+			using (var server = VMwareTestSupport.StartServer("esx.xml"))
+			{
+				var connection = new VMwareVim25Connection("ServiceInstance");
+				connection.Connect(10000, server.SdkUrl(), "root", "esx-secret");
+
+				Assert.Equal(ConnectionState.Connected, connection.State);
+				Assert.Equal("ha-folder-root", connection.Root.Value);
+				Assert.Equal("ha-perfmgr", connection.PerfManager.Value);
+				AboutInfo about = connection.ParseServiceContent();
+				Assert.Equal("VMware ESXi", about.ProductName);
+				Assert.Equal("5.5.0", about.ProductVersion);
+				Assert.Equal(InfrastructureType.Esx, about.InfrastuctureType);
+
+				// a plug-in domain reuses the session by its cookie and may log it out
+				var shared = VMwareVim25Connection.CreateFrom(server.SdkUrl(), connection.GetCookieCollection(), 10000);
+				Assert.Equal(ConnectionState.Connected, shared.State);
+				shared.Logout();
+				shared.DisposeContent();
+				Assert.Null(shared.Root);
+
+				// the session is gone: Disconnect's own logout fails, is only logged, and it still disconnects
+				connection.Disconnect();
+				Assert.Equal(ConnectionState.Disconnected, connection.State);
+				Assert.Null(connection.Service);
+			}
+		}
+
+		[Fact]
+		public void Vim2ConnectionReadsVCenterAndHandsItsCookiesToVim25()
+		{
+			using (var server = VMwareTestSupport.StartServer("vcenter.xml"))
+			{
+				var connection = new VMwareVim2Connection("ServiceInstance");
+				connection.Connect(10000, server.SdkUrl());
+				Assert.Equal(ConnectionState.Disconnected, connection.State);
+				connection.Login("administrator@vsphere.local", "vc-secret");
+
+				AboutInfo about = connection.ParseServiceContent();
+				Assert.Equal(InfrastructureType.VCenter, about.InfrastuctureType);
+				Assert.Equal(InfrastructureType.VirtualCenter, about.InfrastuctureType);
+				Assert.Equal("VMware vCenter Server 5.5.0 build-1750787", about.FullName);
+
+				var vim25 = VMwareVim25Connection.CreateFrom(connection, "ServiceInstance");
+				Assert.Equal("group-d1", vim25.Root.Value);
+				vim25.Logout();
+				Assert.Throws<SoapException>(() => connection.Logout());
+				connection.Disconnect();
+			}
+		}
+
+		[Fact]
+		public void ConnectFailsOnWrongPasswordOrServiceReference()
+		{
+			using (var server = VMwareTestSupport.StartServer("vcenter.xml"))
+			{
+				var connection = new VMwareVim25Connection("ServiceInstance");
+				var ex = Assert.Throws<SoapException>(() => connection.Connect(10000, server.SdkUrl(), "administrator@vsphere.local", "wrong"));
+				Assert.Contains("incorrect user name or password", ex.Message);
+				Assert.Equal(ConnectionState.Disconnected, connection.State);
+				Assert.Empty(connection.GetCookieCollection());
+
+				Assert.Throws<SoapException>(() => new VMwareVim2Connection("NoSuchInstance").Connect(10000, server.SdkUrl()));
+				Assert.Equal(new AboutInfo().InfrastuctureType, new VMwareVim2Connection().ParseServiceContent().InfrastuctureType);
+			}
+		}
+
+		[Fact]
+		public void SupportedVersionsComeFromVersionsDocumentElseWsdl()
+		{
+			using (var server = VMwareTestSupport.StartServer("esx.xml"))
+				Assert.Equal(VmwareServiceVersion.Vim25, Assert.Single(VmwareVersionUtil.GetSupportedVersions(server.SdkUrl() + "/vimService")));
+
+			const string oldHost = "<inventory apiNamespace='urn:vim2'><about fullName='VMware ESX Server 3.0.2' apiType='HostAgent'/></inventory>";
+			using (var server = VMwareTestSupport.StartServer(oldHost))
+			{
+				Assert.Equal(VmwareServiceVersion.Vim2, Assert.Single(VmwareVersionUtil.GetSupportedVersions(server.SdkUrl())));
+				Assert.Empty(VmwareVersionUtil.GetSupportedVersions(server.SdkUrl().Replace("/sdk", "/api")));
+			}
+			Assert.Empty(VmwareVersionUtil.GetSupportedVersions("http://127.0.0.1:1/sdk"));
+			Assert.Throws<ArgumentNullException>(() => VmwareVersionUtil.GetSupportedVersions(null));
+		}
+	}
+}
