@@ -41,8 +41,6 @@ namespace Vim25Api
     [XmlType(Namespace = "urn:vim25")]
     public class HostHostBusAdapter
     {
-        public string device { get; set; }
-        public string model { get; set; }
     }
 
     [XmlType(Namespace = "urn:vim25")]
@@ -62,14 +60,11 @@ namespace Vim25Api
     [XmlType(Namespace = "urn:vim25")]
     public class HostPortGroup
     {
-        public string key { get; set; }
     }
 
     [XmlType(Namespace = "urn:vim25")]
     public class VirtualMachineConfigInfoDatastoreUrlPair
     {
-        public string name { get; set; }
-        public string url { get; set; }
     }
 
     [XmlType(Namespace = "urn:vim25")]
@@ -83,7 +78,6 @@ namespace Vim25Api
     [XmlType(Namespace = "urn:vim25")]
     public class VirtualDevice
     {
-        public int key { get; set; }
     }
 
     [XmlType(Namespace = "urn:vim25")]

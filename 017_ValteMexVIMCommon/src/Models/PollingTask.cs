@@ -8,7 +8,5 @@ namespace ValteMex.VIM.Common.Models
     [Serializable]
     public class PollingTask
     {
-        public int ID { get; set; }
-        public string Name { get; set; }
     }
 }

@@ -10,8 +10,6 @@ namespace ValteMex.VIM.Common.VMWareAPI
     public class VMwarePerformanceCounterValue
     {
         public string CounterName { get; set; }
-        public string Instance { get; set; }
-        public DateTime Timestamp { get; set; }
         public double Value { get; set; }
     }
 
