@@ -377,13 +377,13 @@ namespace ValteMex.VIM.Pollers.HyperV.WMI
 				}
 				// Utilization is left unset when no connected physical adapter reports a speed,
 				// which avoids dividing by zero. The usage rate is in KB/s and the capacity in
-				// kbit/s, so the units differ.
+				// kbit/s, so the rate is taken times 8.
 				if (hostResult.NetworkCapacityKbps > 0)
 				{
 					// Network utilization
-					hostResult.NetworkUtilization.Avg = ((hostResult.NetworkUsageRate.Avg / hostResult.NetworkCapacityKbps) * 100);
-					hostResult.NetworkUtilization.Max = ((hostResult.NetworkUsageRate.Max / hostResult.NetworkCapacityKbps) * 100);
-					hostResult.NetworkUtilization.Min = ((hostResult.NetworkUsageRate.Min / hostResult.NetworkCapacityKbps) * 100);
+					hostResult.NetworkUtilization.Avg = ((hostResult.NetworkUsageRate.Avg * 8 / hostResult.NetworkCapacityKbps) * 100);
+					hostResult.NetworkUtilization.Max = ((hostResult.NetworkUsageRate.Max * 8 / hostResult.NetworkCapacityKbps) * 100);
+					hostResult.NetworkUtilization.Min = ((hostResult.NetworkUsageRate.Min * 8 / hostResult.NetworkCapacityKbps) * 100);
 				}
 				LogPollDetails(LoggingPhase.End, hostResult);
 			}
@@ -597,7 +597,7 @@ namespace ValteMex.VIM.Pollers.HyperV.WMI
 			{
 				// Errors here are swallowed, so a VM's guest name, DNS and IPs can stay empty
 				// while the poll still succeeds.
-				log.DebugFormat("Error getting Msvm_KvpExchangeComponent query.", ex);
+				log.Debug("Error getting Msvm_KvpExchangeComponent query.", ex);
 			}
 		}
 
