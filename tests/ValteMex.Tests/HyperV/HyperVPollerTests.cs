@@ -1,4 +1,5 @@
 using System;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Net;
@@ -80,6 +81,15 @@ namespace ValteMex.Tests.HyperV
 			return (HyperVPollerResult)new HyperVPollerGeneric().Poll(new GlobalSettingsBase(), Node(address), new HyperVPollerSettings { NodeId = 7 }, null);
 		}
 
+		/// <summary>The poll count of this process's Hyper-V poller performance counters.</summary>
+		private static long PollCount()
+		{
+			if (!PerformanceCounterCategory.Exists("ValteMex: PollerVIM Benchmarks"))
+				return 0;
+			using (var counter = new PerformanceCounter("ValteMex: PollerVIM Benchmarks", "AvgWmiHyperVPollerIterator", "PID:" + Process.GetCurrentProcess().Id, true))
+				return counter.RawValue;
+		}
+
 		private static SettingsBase Node(string address)
 		{
 			return new SettingsBase { TargetIP = IPAddress.Parse(address) };
@@ -88,8 +98,10 @@ namespace ValteMex.Tests.HyperV
 		[Fact]
 		public void H1_PollReadsHostAndVirtualMachines()
 		{
+			long polls = PollCount();
 			var result = Poll("127.0.0.1");
 
+			Assert.True(PollCount() > polls);
 			Assert.Equal(ResultState.Success, result.Outcome);
 			Assert.Null(result.CompressedVirtualMachines);
 			var host = result.HyperVHost;
