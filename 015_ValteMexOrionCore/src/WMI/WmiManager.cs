@@ -71,8 +71,9 @@ namespace ValteMex.Net.WMI
 		{
 			if (!(ex is ManagementException || ex is COMException || ex is UnauthorizedAccessException))
 				return ex;
-			return new WmiExceptionBase(string.Format("WMI request '{0}' to {1}\\{2} failed: {3}",
-				request.ObjectQuery, request.TargetComputer, request.RootNamespace, ex.Message.Trim()), ex);
+			string query = request.ObjectQuery == null ? string.Empty : string.Format(" '{0}'", request.ObjectQuery);
+			return new WmiExceptionBase(string.Format("WMI request{0} to {1}\\{2} failed: {3}",
+				query, request.TargetComputer, request.RootNamespace, ex.Message.Trim()), ex);
 		}
 	}
 }
