@@ -168,10 +168,8 @@ Friend NotInheritable Class DataDictionary
                 For Each node In nList
                     tmpField = New DataDictionaryField()
                     If tmpField.Load(node) Then
-                        ' Add throws when the key is already present. The catch below then stops
-                        ' this file with LastError set, and fields after that point in the file
-                        ' are not added.
-                        tmp.Add(tmpField.Key, tmpField)
+                        ' A field already known is replaced, so a reload picks up an edited file.
+                        tmp(tmpField.Key) = tmpField
                     End If
                 Next
                 mDictionaryState = mDictionaryState Or DataDictionaryStates.DictionaryLoaded

@@ -277,4 +277,41 @@ Friend NotInheritable Class DataDictionaryField
 
 #End Region
 
+#Region "Parse Member Function"
+
+    ''' <summary>
+    ''' Formats a value of this field for display. The parser (the field's, or ParserName for this call
+    ''' only) turns the value into its text; without one, FORMAT or UNITS shape it.
+    ''' For example, PARSER "MAC" gives "001A.2B3C.4D5E" and UNITS "bps" gives "100 Mbps".
+    ''' </summary>
+    Friend Function Parse(ByVal Value As Object, Optional ByVal ParserName As String = Nothing) As String
+        If Value Is Nothing OrElse IsDBNull(Value) Then Return String.Empty
+        If ParserName Is Nothing Then ParserName = mParser
+
+        Select Case If(ParserName, String.Empty).Replace(" ", String.Empty).ToUpper(CultureInfo.InvariantCulture)
+            Case "MAC", "MACADDRESS"
+                Return DottedMAC(Value.ToString())
+            Case "IP", "IPADDRESS"
+                Return Value.ToString().Trim()
+            Case "HEX"
+                Return Hex(Value)
+            Case "STATUS", "ITILSTATUS"
+                Return GetStatusDescription(Value.ToString())
+            Case "INTERFACETYPE"
+                Return DiscoveryServices.LookupInterfaceTypeName(CInt(Value))
+            Case "INTERFACETYPEDESCRIPTION"
+                Return DiscoveryServices.LookupInterfaceTypeDescription(CInt(Value))
+            Case "VENDOR"
+                Return Engine.LookupVendor(Value.ToString())
+            Case "MACHINETYPE"
+                Return Engine.LookupMachineType(Value.ToString())
+        End Select
+
+        If Not String.IsNullOrEmpty(mFormatString) Then Return Format(Value, mFormatString)
+        If Not String.IsNullOrEmpty(mUnits) AndAlso IsNumeric(Value) Then Return Convert_To_MB(CDbl(Value), mUnits, False)
+        Return Value.ToString().Trim()
+    End Function
+
+#End Region
+
 End Class

@@ -215,7 +215,7 @@ Public Class MacroParser
 	
 	Public ReadOnly Property ActiveObjectKey As String
 		Get
-			Return mObjectType.Substring(1, 1) & ":" & mActiveObject
+			Return mObjectType.Substring(0, 1) & ":" & mActiveObject
 		End Get
 	End Property
 	
@@ -628,10 +628,11 @@ Public Class MacroParser
 					aliasName = tableName
 					Dim parentID As String = String.Empty
 					
-					If mActiveObjectType.Item(tableName) = True Then
+					If mActiveObjectType.IsParentNetObject(tableName) = True Then
 						' The alias is in a table related to the active object.
 						' We need to select the table first, so build the where criteria now
 						restrictText = GetParentCriteria(tableName, ActiveObject, mActiveObjectType, p, parentID)
+						If restrictText.Length = 0 Then Return "${" + Macro + "}"
 					ElseIf InStr(mActiveObjectType.GetAuxTableJoinClause, tableName, CompareMethod.Text) > 0 Then
 						' The Table is in the default table Opt Names, Alias names referenced from this table must
 						' be referenced through the auxiliary tables.
@@ -682,6 +683,7 @@ Public Class MacroParser
 									tableName = mActiveObjectType.Table
 								Else
 									restrictText = GetParentCriteria(tableName, ActiveObject, mActiveObjectType, p, String.Empty)
+									If restrictText.Length = 0 Then Return "${" + Macro + "}"
 								End If
 							End If
 						End If
@@ -830,6 +832,7 @@ Public Class MacroParser
 								End If
 							End If
 						Else
+							mLastError += vbCrLf & "Exception parsing macro ${" & Macro & "} - " & tableName & " has no column " & rhs
 							Return "${" + Macro + "}"
 						End If
 					End If
@@ -983,7 +986,7 @@ Public Class MacroParser
 		Dim parentCriteria As String = String.Empty
 		
 		' Establishes the criteria to be used in querying the database.
-		If ActiveObjectType.Item(ParentNetObject) = False Then
+		If ActiveObjectType.IsParentNetObject(ParentNetObject) = False Then
 			' Return nothing if the parent net object is not valid.
 			Return String.Empty
 		End If
@@ -1046,7 +1049,7 @@ Public Class MacroParser
 			
 			If Not ddField Is Nothing Then
 				If String.Compare(Parser, "Default", True, System.Globalization.CultureInfo.InvariantCulture) <> 0 Then
-					ddField.Parser = Parser
+					Return ddField.Parse(Value, Parser)
 				End If
 				Return ddField.Parse(Value)
 			End If

@@ -19,6 +19,7 @@ namespace ValteMex.Example
 				{
 					case "subnets": return CollectorAndTopologyCommands.Subnets(rest);
 					case "propertybag": return CollectorAndTopologyCommands.PropertyBagXml(rest);
+					case "macro": return MacroCommands.Macro(rest);
 					default: return Usage();
 				}
 			}

@@ -4,7 +4,7 @@
 -- alert-macro processor (004)
 CREATE TABLE StatusInfo (StatusId INTEGER PRIMARY KEY, ShortDescription TEXT);
 CREATE TABLE Nodes (NodeID INTEGER PRIMARY KEY, Caption TEXT, IP_Address TEXT, SysName TEXT, Status INTEGER,
-  MachineType TEXT, LastBoot TEXT);
+  MachineType TEXT, LastBoot DATETIME);
 CREATE TABLE Interfaces (InterfaceID INTEGER PRIMARY KEY, NodeID INTEGER, Caption TEXT, Status INTEGER,
   AdminStatus INTEGER, OperStatus INTEGER, InBps REAL, OutBps REAL, PhysicalAddress TEXT);
 CREATE TABLE Websites (WebsiteID INTEGER PRIMARY KEY, ServerName TEXT, Port INTEGER, SSLEnabled INTEGER, Type TEXT);
