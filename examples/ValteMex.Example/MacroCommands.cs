@@ -31,7 +31,7 @@ namespace ValteMex.Example
 			}
 			Console.WriteLine(parser.ParseMacros(args[0]));
 			if (!string.IsNullOrEmpty(parser.LastError))
-				Console.WriteLine("LastError:" + parser.LastError);
+				Console.WriteLine("LastError: " + parser.LastError.Trim());
 			return 0;
 		}
 	}

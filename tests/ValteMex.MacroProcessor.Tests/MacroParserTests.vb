@@ -21,8 +21,9 @@ Public Class MacroParserTests
         node.AcknowledgeURL = "/Orion/Ack.aspx?id=7"
         Assert.Equal(Now.Year & " core 1 core-router 10.0.0.1 core-router.lab 2026-12-01 08:30 Up" & vbCrLf,
                      node.ParseMacros("${YEAR} ${ObjectName} ${NodeID} ${Caption} ${IP} ${SystemName} ${LastBoot} ${Status}${CRLF}"))
-        Assert.Equal("2 interfaces; http://orion.lab:8787/Orion/View.aspx?NetObject=N:1 http://orion.lab:8787/Orion/Ack.aspx?id=7",
-                     node.ParseMacros("${SQL:SELECT COUNT(*) FROM Interfaces WHERE NodeID=${NodeID}} interfaces; ${NodeDetailsURL} ${AcknowledgeURL}"))
+        node.AlertID = New Guid("6F9619FF-8B86-D011-B42D-00C04FC964FF")
+        Assert.Equal("2 interfaces; http://orion.lab:8787/Orion/View.aspx?NetObject=N:1 http://orion.lab:8787/Orion/Ack.aspx?id=7 noc@orion.lab Router O'Brien is looking at it",
+                     node.ParseMacros("${SQL:SELECT COUNT(*) FROM Interfaces WHERE NodeID=${NodeID}} interfaces; ${NodeDetailsURL} ${AcknowledgeURL} ${DefaultEmailTo} ${Notes}"))
 
         Dim nic As MacroParser = NewParser("11", "Interface")
         Assert.Equal("core-router - eth0 on core-router: 100 Mbps, 001A.2B3C.4D5E, I:11",
