@@ -307,7 +307,7 @@ Friend NotInheritable Class DataDictionaryField
                 Return Engine.LookupMachineType(Value.ToString())
         End Select
 
-        If Not String.IsNullOrEmpty(mFormatString) Then Return Format(Value, mFormatString)
+        If Not String.IsNullOrEmpty(mFormatString) AndAlso TypeOf Value Is IFormattable Then Return Format(Value, mFormatString)
         If Not String.IsNullOrEmpty(mUnits) AndAlso IsNumeric(Value) Then Return Convert_To_MB(CDbl(Value), mUnits, False)
         Return Value.ToString().Trim()
     End Function

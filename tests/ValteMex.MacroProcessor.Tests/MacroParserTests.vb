@@ -26,8 +26,8 @@ Public Class MacroParserTests
                      node.ParseMacros("${SQL:SELECT COUNT(*) FROM Interfaces WHERE NodeID=${NodeID}} interfaces; ${NodeDetailsURL} ${AcknowledgeURL} ${DefaultEmailTo} ${Notes}"))
 
         Dim nic As MacroParser = NewParser("11", "Interface")
-        Assert.Equal("core-router - eth0 on core-router: 100 Mbps, 001A.2B3C.4D5E, I:11",
-                     nic.ParseMacros("${Caption} on ${Node.Caption}: ${InBps AS BPS}, ${PhysicalAddress}, ${SQL:SELECT 'I:' || ${InterfaceID}}"))
+        Assert.Equal("core-router - eth0 on core-router (Up): 100 Mbps, 001A.2B3C.4D5E, I:11",
+                     nic.ParseMacros("${Caption} on ${Node.Caption} (${Node.Status}): ${InBps AS BPS}, ${PhysicalAddress}, ${SQL:SELECT 'I:' || ${InterfaceID}}"))
         ' innermost first: ${NodeID} of the interface's parent row picks the node
         Assert.Equal("edge-switch", NewParser("21", "Interface").ParseMacros("${SQL:SELECT Caption FROM Nodes WHERE NodeID=${Node.NodeID}}"))
 
