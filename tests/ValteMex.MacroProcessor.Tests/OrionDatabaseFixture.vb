@@ -30,6 +30,7 @@ Public Module OrionDatabaseFixture
             Next
         End Using
         Environment.SetEnvironmentVariable("VALTEMEX_ORION_DB", file)
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() IO.File.Delete(file)
         Return file
     End Function
 End Module
