@@ -24,6 +24,7 @@ namespace ValteMex.Example
 					case "vmware-connect": return VMwareCommands.Connect(rest);
 					case "vim-credentials": return VMwareCommands.Credentials(rest);
 					case "topology": return TopologyCommands.Topology(rest);
+					case "macro": return MacroCommands.Macro(rest);
 					default: return Usage();
 				}
 			}
