@@ -309,7 +309,7 @@ namespace ValteMex.Collector.Contract
 
         public string PrivateData { get; set; }
 
-		public static readonly ValteMex.Collector.Contract.DataContext Empty;
+		public static readonly ValteMex.Collector.Contract.DataContext Empty = new ValteMex.Collector.Contract.DataContext();
 
         public override bool Equals(object obj)
 		{
@@ -386,6 +386,7 @@ namespace ValteMex.Collector.Contract
 		[System.Runtime.Serialization.DataMemberAttribute(Name = "Changed")]
 		private System.Collections.Generic.HashSet<string> _propertiesChanged = new System.Collections.Generic.HashSet<string>();
 
+		[System.Runtime.Serialization.DataMemberAttribute(Name = "PendingPropertiesFromParent", IsRequired = false)]
 		public System.Collections.Generic.IList<string> PendingPropertiesFromParent = new System.Collections.Generic.List<string>();
 
 		private System.Collections.Generic.Dictionary<string, object> _tmpProperties;
@@ -1081,7 +1082,9 @@ namespace ValteMex.Collector.Contract
 			_entityIdentifier = _entityIdentifier != null ? string.Intern(_entityIdentifier) : null;
 			_netObjectType = _netObjectType != null ? string.Intern(_netObjectType) : null;
 			_parentEntityIdentifier = _parentEntityIdentifier != null ? string.Intern(_parentEntityIdentifier) : null;
+			Decompress();
 			InternalizeProperties();
+			PendingPropertiesFromParent = new System.Collections.Generic.List<string>(PendingPropertiesFromParent ?? new string[0]);
 		}
 
 		internal void InternalizeProperties()

@@ -12,6 +12,8 @@ namespace ValteMex.Collector.Contract
 	/// </summary>
 	[Serializable]
 	[DataContract(Name = "EntityProperty", Namespace = "http://schemas.valtemex.com/2009/07/Poller")]
+	[KnownType(typeof(PollingTags.LicensingStatus))]
+	[KnownType(typeof(List<PollingTags.PollingTag>))]
 	public class EntityProperty
 	{
 		/// <summary>

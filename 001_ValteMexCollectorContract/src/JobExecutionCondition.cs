@@ -146,8 +146,8 @@ namespace ValteMex.Collector.Contract
 
 		public override string ToString()
 		{
-			// Formats as "Field:value, Field:value"; Aggregate throws on an empty condition set.
-			return conditions.Select(n => string.Join(":", new object[]{(JobConditionField)n.Key, n.Value})).Aggregate((a, b) => string.Join(", ", new[]{a, b}));
+			// Formats as "Field:value, Field:value"; an empty condition set gives an empty string.
+			return string.Join(", ", conditions.Select(n => string.Join(":", new object[]{(JobConditionField)n.Key, n.Value})));
 		}
 	}
 }

@@ -10,10 +10,9 @@ namespace ValteMex.Collector.Contract
     public sealed class PollingDescription : IEquatable<PollingDescription>
     {
         /// <summary>
-        /// Never assigned, so it stays null; callers comparing against it are comparing against
-        /// null.
+        /// A description with no identifier, entities or data.
         /// </summary>
-        public static readonly PollingDescription Empty;
+        public static readonly PollingDescription Empty = new PollingDescription();
 
         /// <summary>
         /// Gets or sets the description identifier.

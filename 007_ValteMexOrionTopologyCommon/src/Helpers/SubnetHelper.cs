@@ -234,7 +234,7 @@ namespace ValteMex.Orion.Topology.Common.Helpers
 
         /// <summary>
         /// Usable hosts excluding network and broadcast: /24 gives 255 - 1 = 254, /30 gives 2;
-        /// prefixes above 30 give 0.
+        /// prefixes above 30 give 0, and /0 gives int.MaxValue.
         /// </summary>
         public static int GetIPCount(string subnetMask)
         {
@@ -243,7 +243,7 @@ namespace ValteMex.Orion.Topology.Common.Helpers
             uint cidr = SubnetToCIDR(subnetMask);
             if (cidr <= 30)
             {
-                return (int)(uint.MaxValue >> (int)cidr) - 1;
+                return (int)Math.Min((uint.MaxValue >> (int)cidr) - 1, int.MaxValue);
             }
             return 0;
         }
@@ -327,7 +327,8 @@ namespace ValteMex.Orion.Topology.Common.Helpers
         }
 
         /// <summary>
-        /// Lists host addresses of each subnet in order, without network and broadcast addresses.
+        /// Lists host addresses of each subnet in order, without network and broadcast addresses;
+        /// a /31 or /32 subnet has none.
         /// </summary>
         public static List<string> GetAllIPsFromSubnets(IEnumerable<Subnet> subnets)
         {
@@ -337,6 +338,8 @@ namespace ValteMex.Orion.Topology.Common.Helpers
                 IPAddress startAddress;
                 IPAddress endAddress;
                 GetStartEndAddressForSubnet(subnet, out startAddress, out endAddress);
+                if (!ValidateIpRange(startAddress, endAddress))
+                    continue;
                 string startAddressString = startAddress.ToStringIp();
                 list.Add(startAddressString);
                 while (true)
