@@ -68,7 +68,7 @@ namespace ValteMex.Example
 				if (!SubnetHelper.IsCidrNotation(entry, out normalized) || !ValidationHelper.ValidateIPv4(parts[0]))
 					return "not an IPv4 subnet in CIDR notation";
 				var subnet = new Subnet(parts[0], mask);
-				if (!SubnetHelper.ValidateSubnetIPRange(subnet))
+				if (SubnetHelper.GetIPCount(mask) == 0)
 					return "the subnet has no host addresses";
 				if (SubnetHelper.IsHugeSubnet(subnet))
 					return string.Format("the subnet is huge ({0} host addresses)", SubnetHelper.GetIPCount(mask));

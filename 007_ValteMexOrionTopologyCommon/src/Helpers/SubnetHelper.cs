@@ -337,9 +337,9 @@ namespace ValteMex.Orion.Topology.Common.Helpers
             {
                 IPAddress startAddress;
                 IPAddress endAddress;
-                GetStartEndAddressForSubnet(subnet, out startAddress, out endAddress);
-                if (!ValidateIpRange(startAddress, endAddress))
+                if (SubnetToCIDR(subnet.SubnetMask) > 30)
                     continue;
+                GetStartEndAddressForSubnet(subnet, out startAddress, out endAddress);
                 string startAddressString = startAddress.ToStringIp();
                 list.Add(startAddressString);
                 while (true)
