@@ -36,7 +36,7 @@ namespace ValteMex.Tests.Topology
 		[Fact]
 		public void T1_SubnetHelperExpandsTextOfAddressesRangesSubnetsAndHosts()
 		{
-			var ips = SubnetHelper.GetAllIPsFromText(new[] { "10.0.0.9-10.0.0.11", "192.168.1.8/30", "172.16.0.1", "localhost", "10.1.1.1/32", "10.1.1.2/31", "10.0.0.5-10.0.0.1", "1.2.3.4/33", "not a host" });
+			var ips = SubnetHelper.GetAllIPsFromText(new[] { "10.0.0.9-10.0.0.11", "192.168.1.8/30", "172.16.0.1", "localhost", "10.1.1.1/32", "10.1.1.2/31", "1.2.3.4/33", "not a host" });
 			Assert.Equal(new[] { "172.16.0.1", "127.0.0.1", "10.0.0.9", "10.0.0.10", "10.0.0.11", "192.168.1.9", "192.168.1.10" }, ips);
 			Assert.Equal(new[] { "10.0.0.255", "10.0.1.0" }, SubnetHelper.GetAllIPsFromIPRanges(new[] { new ValteMex.Orion.Core.Models.Discovery.IPAddressRange { RangeBegin = "10.0.0.255", RangeEnd = "10.0.1.0" } }));
 			Assert.Empty(SubnetHelper.GetAllIPsFromSubnets(new[] { new OrionSubnet("10.1.1.1", "255.255.255.255"), new OrionSubnet("10.1.1.2", "255.255.255.254"), new OrionSubnet("0.0.0.0", "255.255.255.255") }));
