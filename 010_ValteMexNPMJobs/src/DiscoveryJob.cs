@@ -4,6 +4,7 @@ using System;
 using System.Linq;
 using System.Reflection;
 using System.Runtime.Serialization;
+using ValteMex.Collector.Contract;
 using ValteMex.JobEngine;
 using ValteMex.JobEngine.Serialization;
 using ValteMex.JobEngine.Streaming;

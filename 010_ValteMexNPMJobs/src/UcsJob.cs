@@ -4,6 +4,7 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Xml.Serialization;
+using ValteMex.Collector.Contract;
 using ValteMex.JobEngine;
 using ValteMex.JobEngine.Streaming;
 using ValteMex.Logging;

@@ -125,8 +125,7 @@ namespace ValteMex.NPM.UCS
         /// </summary>
         public static IEnumerable<ManagedObject> GetObjectsByDN(IEnumerable<ManagedObject> items, string dn)
         {
-            var parentDNParts = ParseDN(dn);
-            var filtered = items.Where(i => IsDescendantDN(parentDNParts, i.DistinguishedName)).ToList();
+            var filtered = items.Where(i => IsDescendantDN(i.DistinguishedName, dn)).ToList();
             return filtered;
         }
 

@@ -19,6 +19,8 @@ namespace ValteMex.Example
 				{
 					case "subnets": return CollectorAndTopologyCommands.Subnets(rest);
 					case "propertybag": return CollectorAndTopologyCommands.PropertyBagXml(rest);
+					case "ucs-poll": return NpmCommands.UcsPoll(rest);
+					case "npm-discovery": return NpmCommands.NpmDiscovery(rest);
 					default: return Usage();
 				}
 			}
