@@ -95,7 +95,10 @@ namespace ValteMex.NPM.UCS
         {
             var request = (HttpWebRequest)WebRequest.Create(Uri);
             request.Method = "POST";
-            request.ContentType = "application/x-www-form-urlencoded";
+            request.ContentType = "text/xml";
+            // One connection per request: a pooled connection the manager has closed meanwhile would fail
+            // the next request.
+            request.KeepAlive = false;
             if (_useSsl)
             {
                 // Managers answer with their own self-signed certificate.
