@@ -22,6 +22,13 @@ namespace ValteMex.Tests.Npm
 		/// </summary>
 		private static NpmJobHost Discover(SNMPVersion version, FlatCredential credential)
 		{
+			var host = Describe(version, credential);
+			new DiscoveryJob().Execute((IJobExecutionHost)host);
+			return host;
+		}
+
+		private static NpmJobHost Describe(SNMPVersion version, FlatCredential credential)
+		{
 			var description = DiscoveryJob.CreateJobDescription(new DiscoveryJobDescription
 			{
 				IPAddress = "127.0.0.1",
@@ -32,9 +39,7 @@ namespace ValteMex.Tests.Npm
 				NPMPluginTypeName = "ValteMex.Stubs.NpmSnmp.SnmpInterfaceDiscovery"
 			});
 			description.Credential = new CredentialBase { Data = SerializationHelper<FlatCredential>.ToXmlString(credential) };
-			var host = new NpmJobHost(description);
-			new DiscoveryJob().Execute((IJobExecutionHost)host);
-			return host;
+			return new NpmJobHost(description);
 		}
 
 		private static DiscoveredInterface[] Stored(NpmJobHost host)
@@ -75,9 +80,9 @@ namespace ValteMex.Tests.Npm
 		[Fact]
 		public void DiscoveryJob_WrongCommunityFailsAndStoresNothing()
 		{
-			NpmJobHost host = null;
-			Assert.Throws<TimeoutException>(() => host = Discover(SNMPVersion.SNMP2c, new FlatCredential { CommunityString = "private" }));
-			Assert.Null(host);
+			var host = Describe(SNMPVersion.SNMP2c, new FlatCredential { CommunityString = "private" });
+			Assert.Throws<TimeoutException>(() => new DiscoveryJob().Execute((IJobExecutionHost)host));
+			Assert.Empty(host.Streams);
 		}
 	}
 }
