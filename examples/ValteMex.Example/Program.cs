@@ -25,6 +25,8 @@ namespace ValteMex.Example
 					case "vim-credentials": return VMwareCommands.Credentials(rest);
 					case "topology": return TopologyCommands.Topology(rest);
 					case "macro": return MacroCommands.Macro(rest);
+					case "ucs-poll": return NpmCommands.UcsPoll(rest);
+					case "npm-discovery": return NpmCommands.NpmDiscovery(rest);
 					default: return Usage();
 				}
 			}
