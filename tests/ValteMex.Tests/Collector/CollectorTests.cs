@@ -57,7 +57,7 @@ namespace ValteMex.Tests.Collector
 			public override void CommitResultToDatabase(object key, IEnumerable<PropertyBag> bags) => Committed.Add(key);
 		}
 
-		private static T DataContractRoundTrip<T>(T value)
+		internal static T DataContractRoundTrip<T>(T value)
 		{
 			var serializer = new DataContractSerializer(typeof(T));
 			using (var stream = new MemoryStream())

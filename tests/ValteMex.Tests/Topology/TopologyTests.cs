@@ -1,9 +1,7 @@
 using System;
 using System.Collections.Generic;
-using System.IO;
 using System.Linq;
 using System.Net;
-using System.Runtime.Serialization;
 using ValteMex.MSP.Topology.Models.Models;
 using ValteMex.Orion.Topology.Common;
 using ValteMex.Orion.Topology.Common.CodeStructures;
@@ -121,21 +119,10 @@ namespace ValteMex.Tests.Topology
 			Assert.Throws<FormatException>(() => MapVersionHelper.CompareMapVersions("1.x", "1.0"));
 		}
 
-		private static T RoundTrip<T>(T value)
-		{
-			var serializer = new DataContractSerializer(typeof(T));
-			using (var stream = new MemoryStream())
-			{
-				serializer.WriteObject(stream, value);
-				stream.Position = 0;
-				return (T)serializer.ReadObject(stream);
-			}
-		}
-
 		[Fact]
 		public void MspTopologyJobAndResultSurviveDataContractRoundTrip()
 		{
-			var job = RoundTrip(new TopologyJob
+			var job = Collector.CollectorTests.DataContractRoundTrip(new TopologyJob
 			{
 				TopologyJobId = 4, Name = "site", HopCount = 2, IgnoreIcmpOnly = true,
 				Subnets = new List<ValteMex.MSP.Topology.Models.Models.Subnet> { new ValteMex.MSP.Topology.Models.Models.Subnet { Address = "10.0.0.0", CIDR = 24 } },
@@ -152,7 +139,7 @@ namespace ValteMex.Tests.Topology
 			Assert.Equal("ops", Assert.IsType<WmiCredential>(job.Credentials[1]).UserName);
 			Assert.Equal(CredentialType.WmiCredential, job.Credentials[1].Kind);
 
-			var result = RoundTrip(new TopologyResult
+			var result = Collector.CollectorTests.DataContractRoundTrip(new TopologyResult
 			{
 				Nodes = new List<DiscoveredNode> { new DiscoveredNode { Id = 1, Ip = "10.0.0.1", Roles = new List<DiscoveredRole> { DiscoveredRole.Router } } },
 				Interfaces = new List<DiscoveredInterface> { new DiscoveredInterface { NodeId = 1, InterfaceIndex = 3 } },
