@@ -1,0 +1,21 @@
+using System;
+
+namespace ValteMex.Common.Collections
+{
+	/// <summary>
+	/// A pair of values.
+	/// </summary>
+	[Serializable]
+	public class SWTuple<T1, T2>
+	{
+		public SWTuple(T1 item1, T2 item2)
+		{
+			Item1 = item1;
+			Item2 = item2;
+		}
+
+		public T1 Item1 { get; private set; }
+
+		public T2 Item2 { get; private set; }
+	}
+}
