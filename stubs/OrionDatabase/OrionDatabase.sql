@@ -30,3 +30,7 @@ CREATE TABLE VIM_Hosts (HostID INTEGER PRIMARY KEY AUTOINCREMENT, NodeID INTEGER
 CREATE TABLE VIM_Notifications (Platform INTEGER PRIMARY KEY, NewNodesCount INTEGER, LastChange TEXT);
 CREATE TABLE VIM_OldDiscoveryProfiles (ProfileID INTEGER PRIMARY KEY, PollEsx INTEGER);
 CREATE TABLE VIM_OldDiscoveryProfileCredentials (ProfileID INTEGER, CredentialID INTEGER);
+-- shared credential store and licence source (stubs/OrionServer)
+CREATE TABLE Credential (ID INTEGER PRIMARY KEY AUTOINCREMENT, Name TEXT, Description TEXT, CredentialType TEXT,
+  CredentialOwner TEXT, Username TEXT, Password TEXT);
+CREATE TABLE ModuleExtensions (ModuleName TEXT PRIMARY KEY);
