@@ -316,7 +316,7 @@ namespace ValteMex.VIM.DiscoveryPlugin
 
         #endregion
 
-        public DiscoveryPluginConfigurationBase GetOneTimeJobConfiguration(int? nodeId, IPAddress ip, List<Credential> credentials)
+        public DiscoveryPluginConfigurationBase GetOneTimeJobConfiguration(int? nodeId, IPAddress ip, List<Orion.Core.SharedCredentials.Credential> credentials)
         {
             // The node, address and credentials are not used; a default configuration is returned
             // for every one-time job.

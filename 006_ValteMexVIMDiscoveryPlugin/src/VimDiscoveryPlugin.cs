@@ -231,7 +231,7 @@ namespace ValteMex.VIM.DiscoveryPlugin
                             NodeId = input.Endpoint.GetNodeID() ?? -1,
                             ProfileId = jobContext.ProfileId ?? -1,
 
-                            Platform = (int)VirtualizationPlatform.VMware
+                            Platform = VirtualizationPlatform.VMware
                         };
 
             result.Nodes.AddRange(nodes);

@@ -25,7 +25,7 @@ namespace ValteMex.Stubs.VCenter
         }
     }
 
-    public class VCenterServer : IDisposable
+    public partial class VCenterServer : IDisposable
     {
         public static readonly XNamespace Soap = "http://schemas.xmlsoap.org/soap/envelope/";
         public static readonly XNamespace Vim = "urn:vim25";
@@ -59,6 +59,7 @@ namespace ValteMex.Stubs.VCenter
                 { "Login", Login },
                 { "Logout", Logout }
             };
+            AddPropertyReads();
             listener.Prefixes.Add(string.Format("http://127.0.0.1:{0}/", port));
         }
 
@@ -158,7 +159,9 @@ namespace ValteMex.Stubs.VCenter
             {
                 object result = handler(request, context);
                 var response = new XElement(Vim + (request.Name.LocalName + "Response"));
-                if (result != null)
+                if (result is IEnumerable<XElement> && ((IEnumerable<XElement>)result).All(e => e.Name == Vim + "returnval"))
+                    response.Add(result);
+                else if (result != null)
                     response.Add(new XElement(Vim + "returnval", result));
                 Write(context, 200, Envelope(response));
             }
@@ -255,7 +258,7 @@ namespace ValteMex.Stubs.VCenter
             lock (sessions)
                 sessions[key] = userName;
             // Not Secure: the stand-in speaks plain http and the client must send the cookie back.
-            context.Response.AppendHeader("Set-Cookie", string.Format("{0}=\"{1}\"; Path=/; HttpOnly", SessionCookie, key));
+            context.Response.AppendHeader("Set-Cookie", string.Format("{0}={1}; Path=/; HttpOnly", SessionCookie, key));
             return new object[]
             {
                 new XElement(Vim + "key", key),

@@ -50,6 +50,7 @@ namespace Vim25Api
     {
         public string device { get; set; }
         public string portgroup { get; set; }
+        public HostVirtualNicSpec spec { get; set; }
     }
 
     [XmlType(Namespace = "urn:vim25")]
@@ -57,6 +58,7 @@ namespace Vim25Api
     {
         public string device { get; set; }
         public string mac { get; set; }
+        public PhysicalNicSpec spec { get; set; }
     }
 
     [XmlType(Namespace = "urn:vim25")]
@@ -76,6 +78,7 @@ namespace Vim25Api
     public class GuestNicInfo
     {
         public string network { get; set; }
+        [XmlElement("ipAddress")]
         public string[] ipAddress { get; set; }
         public string macAddress { get; set; }
     }

@@ -8,7 +8,7 @@ using System.Xml.Serialization;
 namespace Vim25Api
 {
     [WebServiceBinding(Name = "VimBinding", Namespace = "urn:vim25")]
-    public class VimService : SoapHttpClientProtocol
+    public partial class VimService : SoapHttpClientProtocol
     {
         /// <remarks>The caller sets Url to the server's SDK endpoint.</remarks>
         public VimService()

@@ -114,11 +114,11 @@ namespace ValteMex.VIM.DiscoveryPlugin.Deduplication
             log.DebugFormat("VMwareVSphereDevice addresses from {0} will be copied into {1}.", sourceEndpoint.ToText(), targetEndpoint.ToText());
             // Source entries come first, and Distinct keeps the first occurrence of each. For
             // example, source [a, b] and target [b, c] give [a, b, c].
-            var ipNames = sourceFeature.IpAddresses.Concat(targetFeature.IpAddresses).Distinct();
-            var ipOrions = sourceFeature.IpAddressesForConsole.Concat(targetFeature.IpAddressesForConsole).Distinct();
-            var ipValids = sourceFeature.IpAddressesValid.Concat(targetFeature.IpAddressesValid).Distinct();
-            // The union sequences are lazy and read the target lists, so they must be enumerated
-            // before those lists are cleared; otherwise the target entries would be lost.
+            var ipNames = sourceFeature.IpAddresses.Concat(targetFeature.IpAddresses).Distinct().ToList();
+            var ipOrions = sourceFeature.IpAddressesForConsole.Concat(targetFeature.IpAddressesForConsole).Distinct().ToList();
+            var ipValids = sourceFeature.IpAddressesValid.Concat(targetFeature.IpAddressesValid).Distinct().ToList();
+            // The unions read the target lists, so they are taken into lists before those lists
+            // are cleared; otherwise the target entries would be lost.
             targetFeature.IpAddresses.Clear();
             targetFeature.IpAddressesForConsole.Clear();
             targetFeature.IpAddressesValid.Clear();

@@ -70,9 +70,8 @@ namespace ValteMex.Orion.Core.SharedCredentials
                 command.Parameters.AddWithValue("@owner", owner);
                 command.Parameters.AddWithValue("@id", id);
                 List<T> found = Read<T>(command, owner, ignoreDecryptErrors);
-                if (found.Count == 0)
-                    throw new ArgumentException(string.Format("Credential {0} of owner {1} does not exist.", id, owner));
-                return found[0];
+                // null when the owner has no credential of that ID (the discovery plug-in skips such IDs)
+                return found.Count == 0 ? null : found[0];
             }
         }
 
