@@ -56,6 +56,7 @@ namespace ValteMex.Tests.Discovery
 
 		public static int NewId()
 		{
+			EnsureDatabase();
 			lock (random)
 				return random.Next(100000, int.MaxValue);
 		}
