@@ -23,6 +23,8 @@ namespace ValteMex.Example
 					case "vim-credentials": return VMwareCommands.Credentials(rest);
 					case "hyperv-poll": return HyperVCommands.Poll(rest);
 					case "hyperv-inventory": return HyperVCommands.Inventory(rest);
+					case "vim-discovery": return DiscoveryCommands.VimDiscovery(rest);
+					case "hyperv-discovery": return DiscoveryCommands.HyperVDiscovery(rest);
 					default: return Usage();
 				}
 			}

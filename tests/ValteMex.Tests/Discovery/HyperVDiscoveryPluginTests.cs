@@ -13,6 +13,8 @@ using static ValteMex.Tests.Discovery.DiscoveryTestSupport;
 
 namespace ValteMex.Tests.Discovery
 {
+	// one at a time: the plug-ins set up the process-wide service locator as they are constructed
+	[Collection("Discovery")]
 	public class HyperVDiscoveryPluginTests
 	{
 		private const string MachineType = "Microsoft Hyper-V Server";

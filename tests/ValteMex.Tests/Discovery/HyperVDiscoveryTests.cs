@@ -1,5 +1,3 @@
-using System;
-using System.IO;
 using System.Linq;
 using System.Net;
 using ValteMex.Orion.Discovery.Contract;
@@ -14,15 +12,10 @@ using static ValteMex.Tests.Discovery.DiscoveryTestSupport;
 
 namespace ValteMex.Tests.Discovery
 {
+	// the HyperV tests' repository folder (stubs/Wmi's sample files), which VALTEMEX_WMI_REPOSITORY names
+	[Collection("WMI repository")]
 	public class HyperVDiscoveryTests
 	{
-		public HyperVDiscoveryTests()
-		{
-			// the HyperV tests point it at a copy of the same repository files
-			if (string.IsNullOrEmpty(Environment.GetEnvironmentVariable("VALTEMEX_WMI_REPOSITORY")))
-				Environment.SetEnvironmentVariable("VALTEMEX_WMI_REPOSITORY", Path.Combine(OutputDir, "HyperV", "repository"));
-		}
-
 		private static DiscoveredEndpoint WmiEndpoint(string address)
 		{
 			var endpoint = Endpoint(address);
@@ -32,7 +25,7 @@ namespace ValteMex.Tests.Discovery
 
 		private static ActivityContext Discover(DiscoveredEndpoint endpoint, DiscoveryFlags flags = null)
 		{
-			var context = Context(new HyperVDiscoveryPlugin().GetJobDescription(null), flags);
+			var context = Context(new HyperVDiscoveryPluginJobDescription(), flags);
 			new HyperVDetection().Run(context, endpoint);
 			var inventory = new HyperVInventory();
 			if (inventory.ShouldExecute(endpoint))

@@ -9,6 +9,8 @@ using static ValteMex.Tests.Discovery.DiscoveryTestSupport;
 
 namespace ValteMex.Tests.Discovery
 {
+	// one at a time: the plug-ins set up the process-wide service locator as they are constructed
+	[Collection("Discovery")]
 	public class VimDetectionTests
 	{
 		private static readonly VimCredentials Root = new VimCredentials { Id = 2, Login = "root", Password = "esx-secret" };
