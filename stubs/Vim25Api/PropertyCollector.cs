@@ -114,7 +114,5 @@ namespace Vim25Api
     public class HostIpConfig
     {
         public string ipAddress { get; set; }
-
-        public string subnetMask { get; set; }
     }
 }
