@@ -25,6 +25,7 @@ namespace ValteMex.Example
 					case "hyperv-inventory": return HyperVCommands.Inventory(rest);
 					case "vim-discovery": return DiscoveryCommands.VimDiscovery(rest);
 					case "hyperv-discovery": return DiscoveryCommands.HyperVDiscovery(rest);
+					case "macro": return MacroCommands.Macro(rest);
 					default: return Usage();
 				}
 			}

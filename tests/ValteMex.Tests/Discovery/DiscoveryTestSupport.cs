@@ -8,6 +8,7 @@ using ValteMex.Orion.Common;
 using ValteMex.Orion.Discovery.Contract;
 using ValteMex.Stubs.VCenter;
 using ValteMex.VIM.DiscoveryPlugin;
+using Xunit;
 
 namespace ValteMex.Tests.Discovery
 {
@@ -17,7 +18,13 @@ namespace ValteMex.Tests.Discovery
 	/// </summary>
 	internal static class DiscoveryTestSupport
 	{
-		private static readonly object sync = new object();
+		/// <summary>
+		/// The discovery tests run one at a time after the others: the plug-ins set up the process-wide service
+		/// locator as they are constructed, and under Mono the first SOAP call in the test domain leaves
+		/// ConfigurationManager.AppSettings empty (the Hyper-V tests read IgnoredIpAddrRegex there).
+		/// </summary>
+		public const string AloneCollection = "Alone";
+
 		private static readonly Random random = new Random();
 
 		public static string OutputDir
@@ -26,21 +33,11 @@ namespace ValteMex.Tests.Discovery
 		}
 
 		/// <summary>
-		/// Points VALTEMEX_ORION_DB at a database made from the schema file, unless it is set already
-		/// (the tests of other areas share it, so each test uses IDs of its own).
+		/// The Orion database of the test run, shared with the VMware tests (each test uses IDs of its own).
 		/// </summary>
 		public static void EnsureDatabase()
 		{
-			lock (sync)
-			{
-				if (!string.IsNullOrEmpty(Environment.GetEnvironmentVariable(SqlHelper.DatabaseSetting)))
-					return;
-				string path = Path.Combine(Path.GetTempPath(), "valtemex-discovery-tests-" + Guid.NewGuid().ToString("N") + ".db");
-				File.Create(path).Dispose();
-				Environment.SetEnvironmentVariable(SqlHelper.DatabaseSetting, path);
-				string schema = string.Join("\n", File.ReadAllLines(Path.Combine(OutputDir, "OrionDatabase.sql")).Where(line => !line.StartsWith("--")));
-				SqlHelper.ExecuteNonQuery(SqlHelper.GetTextCommand(schema));
-			}
+			VMware.VMwareTestSupport.EnsureDatabase();
 		}
 
 		public static object Sql(string sql, params object[] values)
@@ -94,5 +91,10 @@ namespace ValteMex.Tests.Discovery
 		{
 			return new DiscoveredEndpoint(address) { IPAddress = IPAddress.Parse(address), HopLeftCount = hops, IsAlive = true };
 		}
+	}
+
+	[CollectionDefinition(DiscoveryTestSupport.AloneCollection, DisableParallelization = true)]
+	public class AloneCollectionDefinition
+	{
 	}
 }
