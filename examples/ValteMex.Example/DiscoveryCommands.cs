@@ -149,7 +149,7 @@ namespace ValteMex.Example
 			for (int i = 0; i < endpoints.Count; i++)
 				endpoints[i].SetNodeID(i + 1);
 			var result = ((IScheduledResultConvertor)plugin).GetProfileResultFromDiscoveryRun(new DiscoveryRun(endpoints), new DiscoveryJobContext { ProfileId = ProfileId });
-			var discovery = new DiscoveryResultBase { ProfileID = ProfileId };
+			var discovery = new DiscoveryResultBase();
 			discovery.PluginResults.Add(result);
 			plugin.StoreDiscoveryResult(discovery);
 			PrintNodes("Stored profile result", result);
@@ -165,7 +165,7 @@ namespace ValteMex.Example
 				foreach (string pollerType in new[] { "N.Status.ICMP.Native", "N.Cpu.SNMP.HrProcessorLoad", "N.Memory.SNMP.HrStorage" })
 					core.DiscoveredPollers.Add(new DiscoveredPoller { NetObjectID = nodeId, NetObjectType = "N", PollerType = pollerType });
 			}
-			var full = new DiscoveryResultBase { ProfileID = ProfileId };
+			var full = new DiscoveryResultBase();
 			full.PluginResults.Add(core);
 			full.PluginResults.Add(loaded);
 			((IBussinessLayerPostProcessing)plugin).ProcessDiscoveryResult(full);

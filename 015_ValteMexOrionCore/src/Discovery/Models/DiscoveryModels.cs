@@ -68,8 +68,6 @@ namespace ValteMex.Orion.Core.Models.Discovery
 			PluginResults = new List<DiscoveryPluginResultBase>();
 		}
 
-		public int ProfileID { get; set; }
-
 		public List<DiscoveryPluginResultBase> PluginResults { get; private set; }
 
 		/// <summary>
