@@ -27,6 +27,8 @@ namespace ValteMex.Example
 					case "macro": return MacroCommands.Macro(rest);
 					case "ucs-poll": return NpmCommands.UcsPoll(rest);
 					case "npm-discovery": return NpmCommands.NpmDiscovery(rest);
+					case "vim-discovery": return DiscoveryCommands.VimDiscovery(rest);
+					case "hyperv-discovery": return DiscoveryCommands.HyperVDiscovery(rest);
 					default: return Usage();
 				}
 			}

@@ -48,6 +48,7 @@ namespace Vim25Api
     {
         public string device { get; set; }
         public string portgroup { get; set; }
+        public HostVirtualNicSpec spec { get; set; }
     }
 
     [XmlType(Namespace = "urn:vim25")]
@@ -55,6 +56,7 @@ namespace Vim25Api
     {
         public string device { get; set; }
         public string mac { get; set; }
+        public PhysicalNicSpec spec { get; set; }
     }
 
     [XmlType(Namespace = "urn:vim25")]
@@ -71,6 +73,7 @@ namespace Vim25Api
     public class GuestNicInfo
     {
         public string network { get; set; }
+        [XmlElement("ipAddress")]
         public string[] ipAddress { get; set; }
         public string macAddress { get; set; }
     }

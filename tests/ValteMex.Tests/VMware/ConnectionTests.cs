@@ -10,6 +10,9 @@ using Xunit;
 
 namespace ValteMex.Tests.VMware
 {
+	// alone after the others: under Mono the first SOAP call in the test domain leaves ConfigurationManager.AppSettings
+	// empty, which the Hyper-V tests read (see Discovery/DiscoveryTestSupport.cs)
+	[Collection("Alone")]
 	public class ConnectionTests
 	{
 		private static object Field(object target, string name)
