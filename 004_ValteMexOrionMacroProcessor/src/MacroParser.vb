@@ -832,7 +832,6 @@ Public Class MacroParser
 								End If
 							End If
 						Else
-							mLastError += vbCrLf & "Exception parsing macro ${" & Macro & "} - " & tableName & " has no column " & rhs
 							Return "${" + Macro + "}"
 						End If
 					End If

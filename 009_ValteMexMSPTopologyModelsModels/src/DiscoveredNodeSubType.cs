@@ -16,6 +16,15 @@ namespace ValteMex.MSP.Topology.Models.Models
         ICMP,
         [EnumMember]
         WMI,
-        [EnumMember] Agent, [EnumMember] Server, [EnumMember] VirtualInterface, [EnumMember] Workstation, [EnumMember] Other
+        [EnumMember]
+        Agent,
+        [EnumMember]
+        Server,
+        [EnumMember]
+        VirtualInterface,
+        [EnumMember]
+        Workstation,
+        [EnumMember]
+        Other
     }
 }

@@ -34,7 +34,21 @@ namespace ValteMex.MSP.Topology.Models.Models
         [EnumMember] HyperVHost = 19,
         [EnumMember] HyperVGuest = 20,
         [EnumMember] NetworkSegment = 21,
-        [EnumMember] Core = 22, [EnumMember] ToR = 23, [EnumMember] LoadBalancerVA = 24, [EnumMember] WLC = 25, [EnumMember] MPLS = 26, [EnumMember] RTU = 27, [EnumMember] AccessGateway = 28, [EnumMember] Cellular = 29,
-        [EnumMember] VPN = 30, [EnumMember] Media = 31, [EnumMember] UPS = 32, [EnumMember] Storage = 33, [EnumMember] EnergyWise = 34, [EnumMember] SAN = 35, [EnumMember] ADC = 36, [EnumMember] Unclassified = 37
+        [EnumMember] Core = 22,
+        [EnumMember] ToR = 23,
+        [EnumMember] LoadBalancerVA = 24,
+        [EnumMember] WLC = 25,
+        [EnumMember] MPLS = 26,
+        [EnumMember] RTU = 27,
+        [EnumMember] AccessGateway = 28,
+        [EnumMember] Cellular = 29,
+        [EnumMember] VPN = 30,
+        [EnumMember] Media = 31,
+        [EnumMember] UPS = 32,
+        [EnumMember] Storage = 33,
+        [EnumMember] EnergyWise = 34,
+        [EnumMember] SAN = 35,
+        [EnumMember] ADC = 36,
+        [EnumMember] Unclassified = 37
     }
 }

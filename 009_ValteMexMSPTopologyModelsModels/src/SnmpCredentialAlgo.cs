@@ -22,6 +22,13 @@ namespace ValteMex.MSP.Topology.Models.Models
 
         [EnumMember(Value = "aes256")]
         AES256,
-        Des = DES, Aes128 = AES128, Aes192 = AES192, Aes256 = AES256
+
+        Des = DES,
+
+        Aes128 = AES128,
+
+        Aes192 = AES192,
+
+        Aes256 = AES256
     }
 }

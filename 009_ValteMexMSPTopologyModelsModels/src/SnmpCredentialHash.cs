@@ -14,6 +14,8 @@ namespace ValteMex.MSP.Topology.Models.Models
         MD5,
         [EnumMember(Value = "sha1")]
         SHA1,
-        NoAuth = None, Md5 = MD5, Sha1 = SHA1
+        NoAuth = None,
+        Md5 = MD5,
+        Sha1 = SHA1
     }
 }

@@ -15,6 +15,8 @@ namespace ValteMex.MSP.Topology.Models.Models
 		/// Value 3 skips 2; stored or cast integers must use 3 for this level.
 		/// </summary>
 		[EnumMember(Value = "authPriv")] AuthPrivacy = 3,
-		None = NoAuthNoPrivacy, Authentication = AuthNoPrivacy, Privacy = AuthPrivacy
+		None = NoAuthNoPrivacy,
+		Authentication = AuthNoPrivacy,
+		Privacy = AuthPrivacy
 	}
 }

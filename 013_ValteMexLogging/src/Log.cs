@@ -25,16 +25,9 @@ namespace ValteMex.Logging
 			log = LogManager.GetLogger(type);
 		}
 
-		public Log(string name)
-		{
-			log = LogManager.GetLogger(typeof(Log).Assembly, name);
-		}
-
 		public bool IsDebugEnabled => log.IsDebugEnabled;
 
 		public bool IsVerboseEnabled => log.Logger.IsEnabledFor(Level.Verbose);
-
-		public bool IsInfoEnabled => log.IsInfoEnabled;
 
 		public void Verbose(object message) => log.Logger.Log(typeof(Log), Level.Verbose, message, null);
 
@@ -53,8 +46,6 @@ namespace ValteMex.Logging
 		public void DebugFormat(string format, params object[] args) => log.DebugFormat(format, args);
 
 		public void Info(object message) => log.Info(message);
-
-		public void Info(object message, Exception exception) => log.Info(message, exception);
 
 		public void InfoFormat(string format, params object[] args) => log.InfoFormat(format, args);
 

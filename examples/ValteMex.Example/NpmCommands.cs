@@ -41,6 +41,8 @@ namespace ValteMex.Example
 				settings.Requests.Add(new UcsRequest { IP = args[i], Port = int.Parse(args[i + 1]), Login = args[i + 2], Password = args[i + 3] });
 
 			var host = new JobHost(UcsJob.CreateJobDescription(settings));
+			// as the job engine does before it runs a job of 010
+			new LicenseValidator().VerifyLicense();
 			new UcsJob().Execute((IJobExecutionHost)host);
 
 			UcsJobResults stored;
@@ -124,6 +126,7 @@ namespace ValteMex.Example
 			description.Credential = new CredentialBase { Data = SerializationHelper<ValteMex.Orion.Core.Common.Models.SnmpCredentialsV2>.ToXmlString(credential) };
 
 			var host = new JobHost(description);
+			new LicenseValidator().VerifyLicense();
 			try
 			{
 				new DiscoveryJob().Execute((IJobExecutionHost)host);

@@ -1,19 +1,21 @@
 ' Stand-in for the Orion server's SQL Server data access (stubs/OrionDatabase): runs the commands it is
 ' given (text and parameters) on an SQLite file instead, after turning T-SQL's "Top n", "With (NoLock)",
-' "dbo." and string "+" into SQLite's form. The file is the one the connection's Data Source names, else
-' the one the environment variable VALTEMEX_ORION_DB names; the schema is OrionDatabase.sql beside it.
+' "dbo.", "SCOPE_IDENTITY()" and string "+" into SQLite's form. The file is the one the connection's
+' Data Source names, else the one the environment variable VALTEMEX_ORION_DB names; the schema is
+' OrionDatabase.sql beside it.
 Imports System.Data.SqlClient
 Imports System.Text
 Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
 
 Public NotInheritable Class SqlHelper
-	Public Const DatabaseSetting As String = "VALTEMEX_ORION_DB"
+	Private Const DatabaseSetting As String = "VALTEMEX_ORION_DB"
 
 	Private Shared ReadOnly mLiteral As New Regex("'(?:[^']|'')*'")
 	Private Shared ReadOnly mTop As New Regex("\bTop\s*\(?\s*(\d+)\s*\)?\s*", RegexOptions.IgnoreCase)
 	Private Shared ReadOnly mNoLock As New Regex("\s*\bWith\s*\(\s*NoLock\s*\)", RegexOptions.IgnoreCase)
 	Private Shared ReadOnly mDbo As New Regex("(\bdbo|\[dbo\])\.", RegexOptions.IgnoreCase)
+	Private Shared ReadOnly mScopeIdentity As New Regex("\bSCOPE_IDENTITY\s*\(\s*\)", RegexOptions.IgnoreCase)
 
 	Private Sub New()
 	End Sub
@@ -51,7 +53,7 @@ Public NotInheritable Class SqlHelper
 	End Function
 
 	''' <summary>The SQLite file the connection's Data Source names, else the file of VALTEMEX_ORION_DB.</summary>
-	Public Shared Function GetDatabasePath(connection As SqlConnection) As String
+	Friend Shared Function GetDatabasePath(connection As SqlConnection) As String
 		Dim path As String = Nothing
 		If connection IsNot Nothing Then path = connection.DataSource
 		If String.IsNullOrEmpty(path) Then path = Environment.GetEnvironmentVariable(DatabaseSetting)
@@ -62,7 +64,7 @@ Public NotInheritable Class SqlHelper
 	End Function
 
 	''' <summary>Turns the T-SQL the callers write into SQLite's form; string literals stay as they are.</summary>
-	Public Shared Function ToSqlite(sql As String) As String
+	Private Shared Function ToSqlite(sql As String) As String
 		Dim result As New StringBuilder(sql.Length + 10)
 		Dim limit As String = Nothing
 		Dim position As Integer = 0
@@ -73,6 +75,7 @@ Public NotInheritable Class SqlHelper
 			Dim segment As String = sql.Substring(position, segmentEnd - position)
 
 			segment = mDbo.Replace(mNoLock.Replace(segment, String.Empty), String.Empty)
+			segment = mScopeIdentity.Replace(segment, "last_insert_rowid()")
 			Dim top As Match = mTop.Match(segment)
 			If limit Is Nothing AndAlso top.Success Then
 				limit = top.Groups(1).Value

@@ -46,8 +46,6 @@ namespace Vim25Api
     [XmlType(Namespace = "urn:vim25")]
     public class HostVirtualNic
     {
-        public string device { get; set; }
-        public string portgroup { get; set; }
         public HostVirtualNicSpec spec { get; set; }
     }
 
@@ -55,7 +53,6 @@ namespace Vim25Api
     public class PhysicalNic
     {
         public string device { get; set; }
-        public string mac { get; set; }
         public PhysicalNicSpec spec { get; set; }
     }
 
@@ -72,10 +69,8 @@ namespace Vim25Api
     [XmlType(Namespace = "urn:vim25")]
     public class GuestNicInfo
     {
-        public string network { get; set; }
         [XmlElement("ipAddress")]
         public string[] ipAddress { get; set; }
-        public string macAddress { get; set; }
     }
 
     [XmlType(Namespace = "urn:vim25")]

@@ -123,8 +123,6 @@ namespace System.Management
 
 		public ManagementPath Path { get; private set; }
 
-		public bool IsConnected { get { return repository != null; } }
-
 		/// <summary>Opens the target computer's repository and checks that the namespace is there.</summary>
 		public void Connect()
 		{
@@ -147,18 +145,7 @@ namespace System.Management
 
 	public class ObjectQuery
 	{
-		public ObjectQuery()
-		{
-		}
-
-		public ObjectQuery(string query)
-		{
-			QueryString = query;
-		}
-
 		public virtual string QueryString { get; set; }
-
-		public virtual string QueryLanguage { get { return "WQL"; } }
 
 		public override string ToString()
 		{
@@ -212,8 +199,6 @@ namespace System.Management
 		{
 			return Items.FirstOrDefault(p => string.Equals(p.Name, name, StringComparison.OrdinalIgnoreCase));
 		}
-
-		public int Count { get { return Items.Count; } }
 
 		public PropertyData this[string propertyName]
 		{
@@ -299,8 +284,6 @@ namespace System.Management
 		{
 			this.items = items;
 		}
-
-		public int Count { get { return items.Count; } }
 
 		public IEnumerator GetEnumerator()
 		{

@@ -32,7 +32,6 @@ Public Class MacroParserTests
         Assert.Equal("edge-switch", NewParser("21", "Interface").ParseMacros("${SQL:SELECT Caption FROM Nodes WHERE NodeID=${Node.NodeID}}"))
 
         Assert.Equal("a ${NoSuchColumn} b", nic.ParseMacros("a ${NoSuchColumn} b"))
-        Assert.Contains("Interfaces has no column NoSuchColumn", nic.LastError)
     End Sub
 
     <Fact>

@@ -160,7 +160,7 @@ namespace ValteMex.VIM.Data.Db
 			foreach (VimDiscoveryPluginNode node in nodes)
 			{
 				using (SqlCommand command = SqlHelper.GetTextCommand("INSERT INTO VIM_DiscoveryPluginNodes (NodeID, ProfileID, Platform, ServiceURIID, CredentialID, IsVMwareESX, ParentVCenterIP, ProductName, ProductVersion, IPAddresses) " +
-					"VALUES (@nodeId, @profileId, @platform, @uriId, @credentialId, @isEsx, @parent, @productName, @productVersion, @addresses); SELECT last_insert_rowid();"))
+					"VALUES (@nodeId, @profileId, @platform, @uriId, @credentialId, @isEsx, @parent, @productName, @productVersion, @addresses); SELECT SCOPE_IDENTITY();"))
 				{
 					command.Parameters.AddWithValue("@nodeId", node.NodeId);
 					command.Parameters.AddWithValue("@profileId", node.ProfileId);
@@ -290,7 +290,7 @@ namespace ValteMex.VIM.Data.Linq
 		{
 			string sql = host.ID > 0
 				? "UPDATE VIM_Hosts SET NodeID = @nodeId, HostName = @hostName, Platform = @platform, HostStatus = @status, ManagedStatus = @managed, PollingMethod = @method WHERE HostID = @hostId"
-				: "INSERT INTO VIM_Hosts (NodeID, HostName, Platform, HostStatus, ManagedStatus, PollingMethod) VALUES (@nodeId, @hostName, @platform, @status, @managed, @method); SELECT last_insert_rowid();";
+				: "INSERT INTO VIM_Hosts (NodeID, HostName, Platform, HostStatus, ManagedStatus, PollingMethod) VALUES (@nodeId, @hostName, @platform, @status, @managed, @method); SELECT SCOPE_IDENTITY();";
 			using (SqlCommand command = SqlHelper.GetTextCommand(sql))
 			{
 				command.Parameters.AddWithValue("@nodeId", host.NodeID);

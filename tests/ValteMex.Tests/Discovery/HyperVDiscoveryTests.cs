@@ -40,8 +40,8 @@ namespace ValteMex.Tests.Discovery
 			var context = Discover(endpoint);
 
 			Assert.NotNull(endpoint.GetFirstFeatureOfType<DiscoveredHyperVFeature>());
-			// (the link-local ones go by the test configuration's IgnoredIpAddrRegex, which Mono does not always read in time)
-			Assert.Equal(new[] { "10.0.0.21", "2001:db8::21", "10.0.0.22" }, context.NewEndPoints.Select(e => e.IPAddress.ToString()).Where(a => !a.StartsWith("fe80:") && !a.StartsWith("169.254.")));
+			// the link-local ones go by the test configuration's IgnoredIpAddrRegex
+			Assert.Equal(new[] { "10.0.0.21", "2001:db8::21", "10.0.0.22" }, context.NewEndPoints.Select(e => e.IPAddress.ToString()));
 			Assert.All(context.NewEndPoints, e => Assert.True(e.ForceNextIteration && e.HopLeftCount == 2));
 			Assert.All(endpoint.ActivityResults, r => Assert.Equal(DiscoveryOutcome.Success, r.Outcome));
 		}

@@ -4,6 +4,10 @@ using System.IO;
 using System.Linq;
 using System.Net;
 using System.Xml.Linq;
+using log4net;
+using log4net.Appender;
+using log4net.Config;
+using log4net.Repository.Hierarchy;
 using ValteMex.Orion.Pollers.Framework;
 using ValteMex.VIM.Common.Models;
 using ValteMex.VIM.Pollers.HyperV.Poller;
@@ -165,11 +169,15 @@ namespace ValteMex.Tests.HyperV
 		[Fact]
 		public void H1_WmiErrorIsRepeatedThenReportedAsFailure()
 		{
+			var appender = new MemoryAppender();
+			BasicConfigurator.Configure(appender);
 			var result = Poll("127.0.0.2");
+			((Hierarchy)LogManager.GetRepository()).Root.RemoveAppender(appender);
 
 			Assert.Equal(ResultState.Failed, result.Outcome);
 			Assert.Contains("Invalid namespace", result.Error.ErrorMessage);
-			Assert.IsType<HyperVPollerResult>(result);
+			// the default retry count repeats the poll twice before it fails
+			Assert.Contains(appender.GetEvents(), e => e.RenderedMessage.EndsWith(" poll of 127.0.0.2 failed after 3 attempts."));
 		}
 
 		[Fact]

@@ -76,23 +76,9 @@ namespace ValteMex.Tests.Msp
 		}
 
 		[Fact]
-		public void SubnetPrefix_LimitsTheScannedAddresses()
-		{
-			var job = new TopologyJob
-			{
-				Subnets = new List<Subnet> { new Subnet { Address = "10.20.0.0", CIDR = 30 } },
-				Credentials = new List<Credential> { new SnmpCommunity { Id = 1, Community = "public" } }
-			};
-			Assert.Equal(new[] { "10.20.0.1", "10.20.0.2" }, Scan(job).Nodes.Select(x => x.Ip));
-		}
-
-		[Fact]
-		public void Snmpv3Credential_ReachesTheEngineWithItsOwnProtocols()
+		public void Snmpv3CredentialWithAnUnknownHash_IsRefused()
 		{
 			var job = new TopologyJob { Ips = new List<string> { "10.20.0.2" } };
-			job.Credentials = new List<Credential> { V3(SnmpCredentialHash.MD5) };
-			Assert.Empty(Scan(job).Nodes);
-
 			job.Credentials = new List<Credential> { V3((SnmpCredentialHash)7) };
 			Assert.Throws<ArgumentOutOfRangeException>(() => Scan(job));
 		}

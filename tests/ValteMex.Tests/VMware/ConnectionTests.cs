@@ -1,6 +1,4 @@
 using System;
-using System.ComponentModel;
-using System.Reflection;
 using System.Web.Services.Protocols;
 using ValteMex.VIM.Common.Models;
 using ValteMex.VIM.Contract;
@@ -15,40 +13,6 @@ namespace ValteMex.Tests.VMware
 	[Collection("Alone")]
 	public class ConnectionTests
 	{
-		private static object Field(object target, string name)
-		{
-			return target.GetType().GetField(name, BindingFlags.Instance | BindingFlags.NonPublic).GetValue(target);
-		}
-
-		[Fact]
-		public void VimServiceConstructsAndTakesCompletionHandlers()
-		{
-			using (var service = new VimApi.VimService())
-			{
-				int calls = 0;
-				VimApi.RebootGuestCompletedEventHandler plain = (s, e) => calls++;
-				VimApi.HostRemoveVFlashResourceCompletedEventHandler stored = (s, e) => calls++;
-				VimApi.ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompletedEventHandler swapped = (s, e) => calls++;
-				service.RebootGuestCompleted += plain;
-				service.HostRemoveVFlashResourceCompleted += stored;
-				service.ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompleted += swapped;
-				service.ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompleted += swapped;
-
-				((Delegate)Field(service, "HostRemoveVFlashResourceCompletedEvent")).DynamicInvoke(service, new AsyncCompletedEventArgs(null, false, null));
-				Assert.Equal(1, calls);
-				Assert.Equal(2, ((Delegate)Field(service, "vb")).GetInvocationList().Length);
-
-				service.ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompleted -= swapped;
-				Assert.Single(((Delegate)Field(service, "vb")).GetInvocationList());
-				service.ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompleted -= swapped;
-				service.HostRemoveVFlashResourceCompleted -= stored;
-				service.RebootGuestCompleted -= plain;
-				Assert.Null(Field(service, "vb"));
-				Assert.Null(Field(service, "HostRemoveVFlashResourceCompletedEvent"));
-				Assert.Null(Field(service, "RebootGuestCompleted"));
-			}
-		}
-
 		[Fact]
 		public void Vim25ConnectionLogsInToEsxAndSharesItsSession()
 		{

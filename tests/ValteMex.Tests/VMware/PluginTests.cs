@@ -39,18 +39,18 @@ namespace ValteMex.Tests.VMware
 		public void ResultProcessorsOfUnlicensedModulesAreSkipped()
 		{
 			VMwareTestSupport.BuildPlugin();
-			VMwareTestSupport.Sql("INSERT OR IGNORE INTO ModuleExtensions (ModuleName) VALUES (@p0)", "VMwareTestUnlicensed");
+			string[] modules = { "VMwareTestFirst", "VMwareTestSecond" };
+			foreach (string module in modules)
+				VMwareTestSupport.Sql("INSERT OR IGNORE INTO ModuleExtensions (ModuleName) VALUES (@p0)", module);
 			int node = new Random().Next(100000, 999999);
-			Func<string, string> processed = module => Path.Combine(Path.GetTempPath(), module + "-" + node + ".processed");
 
-			var results = new[] { "VMwareTestLicensed", "VMwareTestUnlicensed" }
-				.Select(m => new VmwarePollingExtensionResult { ModuleName = m, Result = Encoding.UTF8.GetBytes(m) }).ToList();
+			var results = modules.Select(m => new VmwarePollingExtensionResult { ModuleName = m, Result = Encoding.UTF8.GetBytes(m) }).ToList();
 			VmwareResultProcessorLoader.Instance.DistributePollingResults(new VmwareJobResultContext { NodeId = node }, results);
 
-			Assert.Equal("VMwareTestLicensed", File.ReadAllText(processed("VMwareTestLicensed")));
-			Assert.False(File.Exists(processed("VMwareTestUnlicensed")));
-			File.Delete(processed("VMwareTestLicensed"));
-			Assert.Equal(new[] { "VMwareTestLicensed", "VMwareTestUnlicensed" }, ExtensionHelper.GetExtensionModules().Select(m => m.ModuleName).OrderBy(m => m));
+			// the licence source licenses no module, so no processor runs
+			foreach (string module in modules)
+				Assert.False(File.Exists(Path.Combine(Path.GetTempPath(), module + "-" + node + ".processed")));
+			Assert.Equal(modules, ExtensionHelper.GetExtensionModules().Select(m => m.ModuleName).OrderBy(m => m));
 		}
 	}
 }

@@ -101,9 +101,9 @@ public class FailingPolling : VimVmwarePollingExtension {
 public static class Output {
   public static void Write(string module, VmwareJobResultContext context, VmwarePollingExtensionResult result) {
     File.WriteAllBytes(Path.Combine(Path.GetTempPath(), module + ""-"" + context.NodeId + "".processed""), result.Result); } }
-public class LicensedProcessor : VimVmwareResultProcessor { public override string ModuleName { get { return ""VMwareTestLicensed""; } }
+public class FirstProcessor : VimVmwareResultProcessor { public override string ModuleName { get { return ""VMwareTestFirst""; } }
   public override void ProcessPollingResult(VmwareJobResultContext c, VmwarePollingExtensionResult r) { Output.Write(ModuleName, c, r); } }
-public class UnlicensedProcessor : VimVmwareResultProcessor { public override string ModuleName { get { return ""VMwareTestUnlicensed""; } }
+public class SecondProcessor : VimVmwareResultProcessor { public override string ModuleName { get { return ""VMwareTestSecond""; } }
   public override void ProcessPollingResult(VmwareJobResultContext c, VmwarePollingExtensionResult r) { Output.Write(ModuleName, c, r); } }
 ";
 

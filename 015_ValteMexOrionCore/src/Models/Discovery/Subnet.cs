@@ -10,10 +10,6 @@ namespace ValteMex.Orion.Core.Models.Discovery
 	[DataContract(Namespace = "http://schemas.valtemex.com/2008/Orion/Discovery")]
 	public class Subnet
 	{
-		public Subnet()
-		{
-		}
-
 		public Subnet(string ip, string mask)
 		{
 			SubnetIP = ip;
