@@ -1,20 +1,16 @@
 using System;
-using System.Data.SqlClient;
-using System.IO;
 using System.Linq;
 using System.Net;
-using System.Net.Sockets;
-using ValteMex.Orion.Common;
 using ValteMex.Orion.Discovery.Contract;
-using ValteMex.Stubs.VCenter;
 using ValteMex.VIM.DiscoveryPlugin;
 using Xunit;
+using static ValteMex.Tests.VMware.VMwareTestSupport;
 
 namespace ValteMex.Tests.Discovery
 {
 	/// <summary>
-	/// The discovery engine's and the Orion server's part for the discovery tests: the Orion database,
-	/// the vCenter stand-in, job descriptions, contexts and endpoints.
+	/// The discovery engine's and the Orion server's part for the discovery tests: IDs and nodes in the
+	/// Orion database, job descriptions, contexts and endpoints.
 	/// </summary>
 	internal static class DiscoveryTestSupport
 	{
@@ -27,51 +23,14 @@ namespace ValteMex.Tests.Discovery
 
 		private static readonly Random random = new Random();
 
-		public static string OutputDir
-		{
-			get { return Path.GetDirectoryName(new Uri(typeof(DiscoveryTestSupport).Assembly.CodeBase).LocalPath); }
-		}
-
 		/// <summary>
-		/// The Orion database of the test run, shared with the VMware tests (each test uses IDs of its own).
+		/// A new ID in the Orion database of the test run, which the VMware tests share (each test uses IDs of its own).
 		/// </summary>
-		public static void EnsureDatabase()
-		{
-			VMware.VMwareTestSupport.EnsureDatabase();
-		}
-
-		public static object Sql(string sql, params object[] values)
-		{
-			EnsureDatabase();
-			using (SqlCommand command = SqlHelper.GetTextCommand(sql))
-			{
-				for (int i = 0; i < values.Length; i++)
-					command.Parameters.AddWithValue("@p" + i, values[i] ?? DBNull.Value);
-				return SqlHelper.ExecuteScalar(command);
-			}
-		}
-
 		public static int NewId()
 		{
 			EnsureDatabase();
 			lock (random)
 				return random.Next(100000, int.MaxValue);
-		}
-
-		public static int FreePort()
-		{
-			var listener = new TcpListener(IPAddress.Loopback, 0);
-			listener.Start();
-			int port = ((IPEndPoint)listener.LocalEndpoint).Port;
-			listener.Stop();
-			return port;
-		}
-
-		public static VCenterServer StartVCenter(string inventory)
-		{
-			var server = new VCenterServer(Path.Combine(OutputDir, "inventories", inventory), FreePort());
-			server.Start();
-			return server;
 		}
 
 		public static VimDiscoveryPluginJobDescription JobDescription(int port, params VimCredentials[] credentials)
@@ -85,6 +44,12 @@ namespace ValteMex.Tests.Discovery
 		public static ActivityContext Context(object jobDescription, DiscoveryFlags flags = null)
 		{
 			return new ActivityContext(new DiscoveryConfigurationManager(new[] { jobDescription }), flags ?? new DiscoveryFlags());
+		}
+
+		/// <summary>A row of Orion's Nodes table with the given ObjectSubType.</summary>
+		public static int OrionNode(string subType)
+		{
+			return Convert.ToInt32(Sql("INSERT INTO Nodes (Caption, ObjectSubType) VALUES ('node', @p0); SELECT last_insert_rowid();", subType));
 		}
 
 		public static DiscoveredEndpoint Endpoint(string address, int hops = 2)

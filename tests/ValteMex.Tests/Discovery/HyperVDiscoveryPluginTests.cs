@@ -10,6 +10,7 @@ using ValteMex.VIM.DiscoveryPlugin;
 using ValteMex.VIM.DiscoveryPlugin.Model;
 using Xunit;
 using static ValteMex.Tests.Discovery.DiscoveryTestSupport;
+using static ValteMex.Tests.VMware.VMwareTestSupport;
 
 namespace ValteMex.Tests.Discovery
 {
@@ -17,11 +18,6 @@ namespace ValteMex.Tests.Discovery
 	public class HyperVDiscoveryPluginTests
 	{
 		private const string MachineType = "Microsoft Hyper-V Server";
-
-		private static int OrionNode(string subType)
-		{
-			return Convert.ToInt32(Sql("INSERT INTO Nodes (Caption, ObjectSubType) VALUES ('node', @p0); SELECT last_insert_rowid();", subType));
-		}
 
 		private static int HostCount(int node)
 		{

@@ -6,6 +6,7 @@ using ValteMex.VIM.DiscoveryPlugin.Activities;
 using ValteMex.VIM.DiscoveryPlugin.Model;
 using Xunit;
 using static ValteMex.Tests.Discovery.DiscoveryTestSupport;
+using static ValteMex.Tests.VMware.VMwareTestSupport;
 
 namespace ValteMex.Tests.Discovery
 {
@@ -18,7 +19,7 @@ namespace ValteMex.Tests.Discovery
 		[Fact]
 		public void Detection_finds_the_esx_host_and_logs_in_with_the_credential_that_fits()
 		{
-			using (var server = StartVCenter("esx.xml"))
+			using (var server = StartServer("esx.xml"))
 			{
 				var endpoint = Endpoint("127.0.0.1");
 				new VimDetection().Run(Context(JobDescription(server.Port, Wrong, Root)), endpoint);
@@ -39,7 +40,7 @@ namespace ValteMex.Tests.Discovery
 		[Fact]
 		public void A_vcenter_reads_as_vcenter_and_a_wrong_password_connects_without_login()
 		{
-			using (var server = StartVCenter("vcenter.xml"))
+			using (var server = StartServer("vcenter.xml"))
 			{
 				var endpoint = Endpoint("127.0.0.1");
 				new VimDetection().Run(Context(JobDescription(server.Port, Wrong)), endpoint);

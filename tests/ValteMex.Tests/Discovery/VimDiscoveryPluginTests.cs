@@ -18,6 +18,7 @@ using ValteMex.VIM.DiscoveryPlugin;
 using ValteMex.VIM.DiscoveryPlugin.Model;
 using Xunit;
 using static ValteMex.Tests.Discovery.DiscoveryTestSupport;
+using static ValteMex.Tests.VMware.VMwareTestSupport;
 
 namespace ValteMex.Tests.Discovery
 {
@@ -31,11 +32,6 @@ namespace ValteMex.Tests.Discovery
 			endpoint.Protocols.Add(new VMwareVSphereService { SuccessfullyConnected = true, SuccessfullyLogged = true, CredentialId = 4, UriId = 1, Uri = "https://{0}/sdk" });
 			endpoint.Features.Add(new VMwareVSphereDevice { IsESX = isEsx, ProductName = product, ProductVersion = "5.5.0", IpAddresses = new List<string> { address } });
 			return endpoint;
-		}
-
-		private static int OrionNode(string subType)
-		{
-			return Convert.ToInt32(Sql("INSERT INTO Nodes (Caption, ObjectSubType) VALUES ('node', @p0); SELECT last_insert_rowid();", subType));
 		}
 
 		[Fact]

@@ -5,6 +5,7 @@ using ValteMex.VIM.DiscoveryPlugin.Activities;
 using ValteMex.VIM.DiscoveryPlugin.Model;
 using Xunit;
 using static ValteMex.Tests.Discovery.DiscoveryTestSupport;
+using static ValteMex.Tests.VMware.VMwareTestSupport;
 
 namespace ValteMex.Tests.Discovery
 {
@@ -16,7 +17,7 @@ namespace ValteMex.Tests.Discovery
 		/// </summary>
 		private static ActivityContext Discover(string inventory, VimCredentials credentials, DiscoveredEndpoint endpoint, DiscoveryFlags flags = null)
 		{
-			using (var server = StartVCenter(inventory))
+			using (var server = StartServer(inventory))
 			{
 				var context = Context(JobDescription(server.Port, credentials), flags);
 				new VimDetection().Run(context, endpoint);

@@ -1,8 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
-using System.Net;
-using System.Net.Sockets;
 using ValteMex.Collector.Contract;
 using ValteMex.JobEngine;
 using ValteMex.JobEngine.Streaming;
@@ -32,21 +30,12 @@ namespace ValteMex.Tests.Npm
 
 		public Stream CreateStream(string streamName) => Streams[streamName] = new MemoryStream();
 
-		public static int FreePort()
-		{
-			var probe = new TcpListener(IPAddress.Loopback, 0);
-			probe.Start();
-			int port = ((IPEndPoint)probe.LocalEndpoint).Port;
-			probe.Stop();
-			return port;
-		}
-
 		/// <summary>
 		/// The UCS Manager stand-in with its sample inventory on 127.0.0.1, on a free port.
 		/// </summary>
 		public static UcsManagerServer StartUcsManager(out int port)
 		{
-			port = FreePort();
+			port = VMware.VMwareTestSupport.FreePort();
 			var server = new UcsManagerServer(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample-inventory.xml"));
 			server.Start(port);
 			return server;

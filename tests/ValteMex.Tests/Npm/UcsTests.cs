@@ -48,7 +48,7 @@ namespace ValteMex.Tests.Npm
 			int port;
 			using (NpmJobHost.StartUcsManager(out port))
 			{
-				var results = Poll(Request(port, "wrong"), Request(port, "ucs-secret"), Request(NpmJobHost.FreePort(), "ucs-secret")).Results;
+				var results = Poll(Request(port, "wrong"), Request(port, "ucs-secret"), Request(VMware.VMwareTestSupport.FreePort(), "ucs-secret")).Results;
 
 				Assert.Equal(new[] { UcsResultType.Failed, UcsResultType.Success, UcsResultType.Failed }, results.Select(r => r.ResultType).ToArray());
 				// The error reply's description, then the reply itself.
@@ -74,7 +74,7 @@ namespace ValteMex.Tests.Npm
 				}
 				using (var refused = new UcsConnection(address, "monitor", "ucs-secret", false))
 					Assert.Equal(UCSConnectionStatusEnum.LoginFailed, refused.TryConnect());
-				using (var absent = new UcsConnection(UcsSystem.CreateFullIP("127.0.0.1", NpmJobHost.FreePort()), "admin", "ucs-secret", false))
+				using (var absent = new UcsConnection(UcsSystem.CreateFullIP("127.0.0.1", VMware.VMwareTestSupport.FreePort()), "admin", "ucs-secret", false))
 					Assert.Equal(UCSConnectionStatusEnum.UnableToConnect, absent.TryConnect());
 			}
 		}

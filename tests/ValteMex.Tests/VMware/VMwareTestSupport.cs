@@ -1,10 +1,12 @@
 using System;
 using System.CodeDom.Compiler;
+using System.Data.SqlClient;
 using System.IO;
 using System.Net;
 using System.Net.Sockets;
 using Microsoft.CSharp;
 using Mono.Data.Sqlite;
+using ValteMex.Orion.Common;
 using ValteMex.Stubs.VCenter;
 
 namespace ValteMex.Tests.VMware
@@ -30,13 +32,18 @@ namespace ValteMex.Tests.VMware
 			string file = inventory.StartsWith("<") ? Path.GetTempFileName() : Path.Combine(OutputDir, "inventories", inventory);
 			if (inventory.StartsWith("<"))
 				File.WriteAllText(file, inventory);
+			var server = new VCenterServer(file, FreePort());
+			server.Start();
+			return server;
+		}
+
+		public static int FreePort()
+		{
 			var probe = new TcpListener(IPAddress.Loopback, 0);
 			probe.Start();
 			int port = ((IPEndPoint)probe.LocalEndpoint).Port;
 			probe.Stop();
-			var server = new VCenterServer(file, port);
-			server.Start();
-			return server;
+			return port;
 		}
 
 		public static string SdkUrl(this VCenterServer server)
@@ -71,19 +78,14 @@ namespace ValteMex.Tests.VMware
 			}
 		}
 
-		public static void Sql(string sql, params object[] values)
+		public static object Sql(string sql, params object[] values)
 		{
 			EnsureDatabase();
-			using (var connection = new SqliteConnection("Data Source=" + Environment.GetEnvironmentVariable("VALTEMEX_ORION_DB") + ";Version=3"))
+			using (SqlCommand command = SqlHelper.GetTextCommand(sql))
 			{
-				connection.Open();
-				using (var command = connection.CreateCommand())
-				{
-					command.CommandText = sql;
-					for (int i = 0; i < values.Length; i++)
-						command.Parameters.AddWithValue("@p" + i, values[i]);
-					command.ExecuteNonQuery();
-				}
+				for (int i = 0; i < values.Length; i++)
+					command.Parameters.AddWithValue("@p" + i, values[i] ?? DBNull.Value);
+				return SqlHelper.ExecuteScalar(command);
 			}
 		}
 
