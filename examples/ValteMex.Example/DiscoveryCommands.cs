@@ -44,12 +44,18 @@ namespace ValteMex.Example
 				string.Join(", ", job.SelectedVmWareCredentials.Select(c => c.Id + " " + c.Login)),
 				string.Join(", ", job.WebServiceURIs.Select(u => u.Id + " " + u.Uri)), job.ProbeTimeout);
 
+			// the newest indication before this run: only a later one is this run's
+			object lastIndication = Scalar("SELECT IFNULL(MAX(IndicationID), 0) FROM Indications");
 			List<DiscoveredEndpoint> endpoints = Discover(plugin, job, address);
 			Deduplicate(plugin, endpoints);
 			return StoreProcessImport(plugin, endpoints, "SNMP", () =>
 			{
-				object indication = Scalar("SELECT Properties FROM Indications WHERE IndicationType = 'DISCOVERY_IMPORT_VIM_INDICATION' ORDER BY IndicationID DESC LIMIT 1");
-				Console.WriteLine("Indication DISCOVERY_IMPORT_VIM_INDICATION: {0}", indication);
+				using (SqlCommand command = SqlHelper.GetTextCommand("SELECT Properties FROM Indications WHERE IndicationType = 'DISCOVERY_IMPORT_VIM_INDICATION' AND IndicationID > @last ORDER BY IndicationID DESC LIMIT 1"))
+				{
+					command.Parameters.AddWithValue("@last", lastIndication);
+					object indication = SqlHelper.ExecuteScalar(command);
+					Console.WriteLine(indication == null ? "No DISCOVERY_IMPORT_VIM_INDICATION published" : "Indication DISCOVERY_IMPORT_VIM_INDICATION: {0}", indication);
+				}
 			});
 		}
 
