@@ -11,8 +11,8 @@ namespace ValteMex.VIM.VMware.Util.SSLPolicy
         public bool CheckValidationResult(
              ServicePoint sp, X509Certificate cert, WebRequest req, int problem)
         {
-            // Always accept
-            return true;
+            // Accepts the certificate only when the platform found no problem with it
+            return problem == 0;
 
         }
     }

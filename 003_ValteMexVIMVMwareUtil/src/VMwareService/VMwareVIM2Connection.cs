@@ -88,6 +88,7 @@ namespace ValteMex.VIM.VMware.Util.VMwareService
         public override void Login(string login, string password)
         {
             userSession = Service.Login(vimServiceContent.sessionManager, login, password, null);
+            State = ConnectionState.Connected;
         }
 
         public override void Logout()

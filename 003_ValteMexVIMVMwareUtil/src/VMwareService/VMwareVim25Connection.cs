@@ -168,8 +168,8 @@ namespace ValteMex.VIM.VMware.Util.VMwareService
         }
 
         /// <summary>
-        /// This opens the proxy and reads the service content only. State stays unchanged, and
-        /// Login must be called separately.
+        /// This opens the proxy and reads the service content only. State stays unchanged until
+        /// Login, which must be called separately.
         /// </summary>
         public override void Connect(int timeout, string url)
         {
@@ -189,6 +189,7 @@ namespace ValteMex.VIM.VMware.Util.VMwareService
         {
             // Login requires Connect to have run first. vimServiceContent is null before that.
             userSession = Service.Login(vimServiceContent.sessionManager, login, password, null);
+            State = ConnectionState.Connected;
         }
 
         public override void Logout()

@@ -70,6 +70,9 @@ namespace ValteMex.VIM.VMware.Util.VMwareService
             catch (WebException ex)
             {                
                 log.Debug("Unable to retrieve WSDL version XML file", ex);                
+                // An error status carries a response that holds its connection until closed.
+                if (ex.Response != null)
+                    ex.Response.Close();
                 readingVersionSucceed = false;
             }
             catch (Exception ex)

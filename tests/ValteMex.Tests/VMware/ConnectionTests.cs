@@ -3,6 +3,7 @@ using System.Web.Services.Protocols;
 using ValteMex.VIM.Common.Models;
 using ValteMex.VIM.Contract;
 using ValteMex.VIM.VMware.Util;
+using ValteMex.VIM.VMware.Util.SSLPolicy;
 using ValteMex.VIM.VMware.Util.VMwareService;
 using Xunit;
 
@@ -80,6 +81,14 @@ namespace ValteMex.Tests.VMware
 				Assert.Throws<SoapException>(() => new VMwareVim2Connection("NoSuchInstance").Connect(10000, server.SdkUrl()));
 				Assert.Equal(new AboutInfo().InfrastuctureType, new VMwareVim2Connection().ParseServiceContent().InfrastuctureType);
 			}
+		}
+
+		[Fact]
+		public void CertificatePolicyAcceptsOnlyACertificateWithoutProblem()
+		{
+			const int untrustedRoot = unchecked((int)0x800B0109);
+			Assert.False(new TrustAllCertificatePolicy().CheckValidationResult(null, null, null, untrustedRoot));
+			Assert.True(new TrustAllCertificatePolicy().CheckValidationResult(null, null, null, 0));
 		}
 
 		[Fact]
