@@ -17,7 +17,7 @@ namespace ValteMex.Orion.Topology.Common.Helpers
 
         public static string CidrToDecimalMask(int cidr)
         {
-            if (cidr > 32)
+            if (cidr > 32 || cidr < 0)
             {
                 throw new ArgumentException("CIDR-notation vor IPv4 was not correct");
             }
@@ -102,8 +102,8 @@ namespace ValteMex.Orion.Topology.Common.Helpers
             }
 
             IPAddress ip;
-            // TryParse also accepts IPv6 text, and only the prefix is range-checked against 32.
-            if (!IPAddress.TryParse(parts[0], out ip))
+            // TryParse also accepts IPv6 text, so the address must be IPv4 for the prefix range of 0 to 32.
+            if (!IPAddress.TryParse(parts[0], out ip) || ip.AddressFamily != AddressFamily.InterNetwork)
             {
                 return false;
             }

@@ -52,6 +52,8 @@ namespace ValteMex.Tests.Topology
 			Assert.True(SubnetHelper.IsCidrNotation("10.0.0.0/08", out var cidr));
 			Assert.Equal("10.0.0.0/8", cidr);
 			Assert.False(SubnetHelper.IsCidrNotation("10.0.0.0/33", out cidr));
+			Assert.False(SubnetHelper.IsCidrNotation("10.0.0.0/-8", out cidr));
+			Assert.False(SubnetHelper.IsCidrNotation("2001:db8::/32", out cidr));
 			Assert.False(SubnetHelper.IsCidrNotation("10.0.0.0", out cidr));
 			Assert.True(SubnetHelper.IsIpRange(" 10.0.0.1-10.0.0.1 ", out var range));
 			Assert.Equal("10.0.0.1-10.0.0.1", range);
