@@ -169,11 +169,20 @@ namespace ValteMex.VIM.Contract
                             }
                             #endregion
                             
-                            ObjectHandle handle = sandboxDomain.CreateInstanceFrom(assemblyName,
+                            object extensionObj;
+                            try
+                            {
+                                ObjectHandle handle = sandboxDomain.CreateInstanceFrom(assemblyName,
                                                                                        type.FullName);
-                            // Unwrap returns a remoting proxy for a MarshalByRefObject, so later
-                            // calls run in the plug-in domain.
-                            object extensionObj = handle.Unwrap();
+                                // Unwrap returns a remoting proxy for a MarshalByRefObject, so later
+                                // calls run in the plug-in domain.
+                                extensionObj = handle.Unwrap();
+                            }
+                            catch
+                            {
+                                AppDomain.Unload(sandboxDomain);
+                                throw;
+                            }
                             if (extensionObj != null && extensionObj is T)
                             {
                                 T extension = (T) extensionObj;
@@ -189,7 +198,12 @@ namespace ValteMex.VIM.Contract
                                 else
                                 {
                                     log.ErrorFormat("Result processor object for module '{0}' is already loaded.", extension.ModuleName);
+                                    AppDomain.Unload(sandboxDomain);
                                 }
+                            }
+                            else
+                            {
+                                AppDomain.Unload(sandboxDomain);
                             }
                         }
                     }
