@@ -416,7 +416,12 @@ namespace ValteMex.VIM.Pollers.HyperV.WMI
 					var vmsManagementServiceClass = new ManagementClass(virtualization.Scope, vmsManagementServiceClassPath, null);
 					// Only the first management service instance is used. Without one, the poll
 					// fails with the second resource message.
-					ManagementObject vmsManagementService = vmsManagementServiceClass.GetInstances().Cast<ManagementObject>().FirstOrDefault();
+					ManagementObject vmsManagementService;
+					using (vmsManagementServiceClass)
+					using (var vmsManagementServiceInstances = vmsManagementServiceClass.GetInstances())
+					{
+						vmsManagementService = vmsManagementServiceInstances.Cast<ManagementObject>().FirstOrDefault();
+					}
 					bool hostAttributesLoaded = false;
 					if (vmsManagementService != null)
 					{
