@@ -100,6 +100,9 @@ namespace ValteMex.VIM.VMware.Util.VMwareService
                 catch (Exception ex)
                 {                    
                     log.Error("Exception occured when trying to load service WSDL XML file", ex);                    
+                    var webException = ex as WebException;
+                    if (webException != null && webException.Response != null)
+                        webException.Response.Close();
                 }
 
             }
