@@ -12,6 +12,8 @@ Public Class MacroParser
 	Private Shared mMacroHTMLRegExPattern As Regex = New Regex("\@\{[^\}]*\}", RegexOptions.Compiled)
 	Private Shared mMacroRegExPattern As Regex = New Regex("\$\{[^\}]*\}", RegexOptions.Compiled)
 	Private Shared mMacroFinderRegEx As Regex = New Regex("\$\{(?=[^\{]*\}).*?\}", RegexOptions.Compiled)
+	' stands for "${" in a value put into the text, so that the next pass does not parse the value as a macro
+	Private Const mValueMacroStart As String = "$" & vbNullChar & "{"
 	Private Shared mGuidMacroFinderRegEx As Regex = New Regex("(\{)[0-9a-fA-F]{8}\-[0-9a-fA-F]{4}\-[0-9a-fA-F]{4}\-[0-9a-fA-F]{4}\-[0-9a-fA-F]{12}(\})", RegexOptions.Compiled)
 	Private Shared mSQLMacroFinderRegEx As Regex = New Regex("\$@[^@]*@", RegexOptions.Compiled)
 	Private Shared mPrepareMacroForSQL As Regex = New Regex("(\${SQL:[^}]*) ( (\${) ([^}]*) (}) ([^}$]*) ) ([^}]*})", RegexOptions.Compiled Or RegexOptions.IgnorePatternWhitespace)
@@ -340,16 +342,16 @@ Public Class MacroParser
 		While mMacroFinderRegEx.IsMatch(Macro)
 			newMacro = mMacroFinderRegEx.Replace(Macro, mMatchEvaluator)
 			' if we made a succesfull replace, check if there
-			' are any more macros within the parsed text
+			' are any more macros around the values (values are not parsed again)
 			If newMacro.Equals(Macro) Then
-				Return Macro
+				Return Macro.Replace(mValueMacroStart, "${")
 			End If
 			
 			Macro = newMacro
 		End While
 		
 		' return the text
-		Return Macro
+		Return Macro.Replace(mValueMacroStart, "${")
 	End Function
 	
 	' this function parses a string (the passed message) for all text enclosed in
@@ -472,6 +474,8 @@ Public Class MacroParser
 				If mCalledForSQL AndAlso Not parsedValue Is Nothing Then
 					' values placed into SQL text have their quotes doubled so they stay literals
 					parsedValue = parsedValue.Replace("'", "''")
+				ElseIf Not parsedValue Is Nothing Then
+					parsedValue = parsedValue.Replace("${", mValueMacroStart)
 				End If
 			Catch
 				' just leave this message alone
@@ -1084,7 +1088,7 @@ Public Class MacroParser
 	End Function
 	
 	Private Function ParseCommonMacros(Parm As String, Optional CalledBySQLMacro As Boolean = False) As String
-		If String.Compare(mActiveObjectType.IDField, Parm, True, System.Globalization.CultureInfo.InvariantCulture) = 0 Then
+		If Not mActiveObjectType Is Nothing AndAlso String.Compare(mActiveObjectType.IDField, Parm, True, System.Globalization.CultureInfo.InvariantCulture) = 0 Then
 			Return mActiveObject
 		End If
 		

@@ -129,4 +129,15 @@ Public Class MacroParserTests
         parser.MyDBConnection = Nothing
         Assert.Equal("x ${Caption}", parser.ParseMacros("x ${Caption}"))
     End Sub
+
+    <Fact>
+    Public Sub Values_AreNotParsedAgain_AndCommonMacrosNeedNoObjectType()
+        Dim parser As MacroParser = NewParser("1", "Node")
+        parser.ObjectName = "lab ${NodeID}"
+        Assert.Equal("lab ${NodeID} core-router", parser.ParseMacros("${ObjectName} ${Caption OF ${ObjectType}}"))
+
+        Dim plain As New MacroParser()
+        plain.AlertName = "CPU load"
+        Assert.Equal(Now.Year & " CPU load", plain.ParseMacros("${YEAR} ${AlertName}"))
+    End Sub
 End Class
