@@ -100,8 +100,9 @@ Friend NotInheritable Class DataDictionary
     Friend Sub Clear()
         Dim tmp As Hashtable = CType(mDataDictionaryFieldsCache(mDictionaryFolder), Hashtable)
         ' Empties the shared table for this folder, which affects every instance that points at
-        ' it.
+        ' it. Its last refresh is forgotten too, so the next Refresh reads the files again.
         tmp.Clear()
+        mLastUpdates.Remove(mDictionaryFolder)
         mDictionaryState = DataDictionaryStates.None
     End Sub
 
@@ -112,7 +113,8 @@ Friend NotInheritable Class DataDictionary
     Friend Function Refresh(ByVal DictionaryLoadFolder As String) As Boolean
 
         ' The expiry is tracked per mDictionaryFolder, not per DictionaryLoadFolder. A call within
-        ' a minute of any refresh of this folder returns True without reading files.
+        ' a minute of any refresh of this folder since its last Clear returns True without reading
+        ' files.
         If Not (IsExpired()) Then Return True
 
 

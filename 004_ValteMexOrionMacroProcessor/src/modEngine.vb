@@ -671,7 +671,7 @@ Friend NotInheritable Class NetObjectTypes
             nodes = doc.SelectNodes("/NetObjects/NetObject")
             For Each node In nodes
                 netObj = New NetObjectType
-                If netObj.Load(node) And Not mDictionary.ContainsKey(netObj.Name) Then
+                If netObj.Load(node) AndAlso Not mDictionary.ContainsKey(netObj.Name) Then
                     mDictionary.Add(netObj.Name, netObj)
                 End If
             Next

@@ -140,4 +140,24 @@ Public Class MacroParserTests
         plain.AlertName = "CPU load"
         Assert.Equal(Now.Year & " CPU load", plain.ParseMacros("${YEAR} ${AlertName}"))
     End Sub
+
+    <Fact>
+    Public Sub Definitions_SkipNamelessTypesAndReloadAfterClear()
+        Dim types As New NetObjectTypes()
+        types.RefreshFromXml("<NetObjects><NetObject TABLE=""Volumes"" IDFIELD=""VolumeID""/><NetObject NAME=""Volume"" TABLE=""Volumes"" IDFIELD=""VolumeID""/></NetObjects>")
+        Assert.Equal("Volumes", types.LookupTableName("Volume"))
+
+        Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "ff-" & Guid.NewGuid().ToString("N"))).FullName
+        Try
+            IO.File.WriteAllText(Path.Combine(folder, "Test.FieldFormats"), "<FieldFormats><Field TABLE=""Nodes"" NAME=""Vendor""/></FieldFormats>")
+            Dim dictionary As New DataDictionary()
+            dictionary.DictionaryFolder = folder
+            Assert.True(dictionary.Refresh(Nothing))
+            dictionary.Clear()
+            Assert.True(dictionary.Refresh(Nothing))
+            Assert.Equal(1, dictionary.Count)
+        Finally
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
 End Class
