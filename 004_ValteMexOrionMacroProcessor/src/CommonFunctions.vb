@@ -49,7 +49,7 @@ Friend Module CommonFunctions
         ' Any exception while opening or reading the key yields DefaultValue, so callers never see
         ' a registry error.
         Try
-            Using thisSubKey As Microsoft.Win32.RegistryKey = ParentKey.OpenSubKey(SubKey, True)
+            Using thisSubKey As Microsoft.Win32.RegistryKey = ParentKey.OpenSubKey(SubKey, False)
                 If thisSubKey IsNot Nothing Then
                     Dim RegistryValue As Object = thisSubKey.GetValue(ValueName)
                     If RegistryValue IsNot Nothing Then

@@ -152,8 +152,8 @@ Friend NotInheritable Class Engine
 
         ' The search starts at index 12, past the 12-character "1.3.6.1.4.1." prefix. So
         ' "1.3.6.1.4.1.9.1.5" gives the vendor ID "1.3.6.1.4.1.9.", and the machine-type
-        ' lookup starts from that enterprise number.
-        Dim index As Int32 = sysObjectId.IndexOf("."c, 12)
+        ' lookup starts from that enterprise number. A shorter ID has no vendor part.
+        Dim index As Int32 = If(sysObjectId.Length > 12, sysObjectId.IndexOf("."c, 12), -1)
 
         If index > -1 Then
             Try
