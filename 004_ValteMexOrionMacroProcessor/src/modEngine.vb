@@ -152,8 +152,8 @@ Friend NotInheritable Class Engine
 
         ' The search starts at index 12, past the 12-character "1.3.6.1.4.1." prefix. So
         ' "1.3.6.1.4.1.9.1.5" gives the vendor ID "1.3.6.1.4.1.9.", and the machine-type
-        ' lookup starts from that enterprise number.
-        Dim index As Int32 = sysObjectId.IndexOf("."c, 12)
+        ' lookup starts from that enterprise number. A shorter ID has no vendor part.
+        Dim index As Int32 = If(sysObjectId.Length > 12, sysObjectId.IndexOf("."c, 12), -1)
 
         If index > -1 Then
             Try
@@ -671,7 +671,7 @@ Friend NotInheritable Class NetObjectTypes
             nodes = doc.SelectNodes("/NetObjects/NetObject")
             For Each node In nodes
                 netObj = New NetObjectType
-                If netObj.Load(node) And Not mDictionary.ContainsKey(netObj.Name) Then
+                If netObj.Load(node) AndAlso Not mDictionary.ContainsKey(netObj.Name) Then
                     mDictionary.Add(netObj.Name, netObj)
                 End If
             Next
