@@ -57,7 +57,12 @@ namespace ValteMex.Collector.Contract
         /// <param name="bag">Found entities.</param>
         protected void DataReady(ValteMex.Collector.Contract.PropertyBag bag)
 		{
-			this.consumers.ForEach(n => n.OnProcessData(bag));
+			System.Collections.Generic.List<ValteMex.Collector.Contract.IResultConsumer> current;
+			lock (consumers)
+			{
+				current = new System.Collections.Generic.List<ValteMex.Collector.Contract.IResultConsumer>(consumers);
+			}
+			current.ForEach(n => n.OnProcessData(bag));
 		}
 
         /// <summary>

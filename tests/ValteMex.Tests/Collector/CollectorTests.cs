@@ -42,7 +42,8 @@ namespace ValteMex.Tests.Collector
 		private class Consumer : IResultConsumer
 		{
 			public readonly List<PropertyBag> Received = new List<PropertyBag>();
-			public void OnProcessData(PropertyBag result) => Received.Add(result);
+			public Action Then;
+			public void OnProcessData(PropertyBag result) { Received.Add(result); Then?.Invoke(); }
 		}
 
 		private class Plan : PollingPlan
@@ -84,9 +85,15 @@ namespace ValteMex.Tests.Collector
 			provider.Push(new PropertyBag { ["Status"] = 1 });
 			unsubscribe.Dispose();
 			provider.Push(new PropertyBag { ["Status"] = 2 });
+			var once = new Consumer();
+			var onceSubscription = provider.Subscribe(once);
+			once.Then = () => { onceSubscription.Dispose(); provider.Subscribe(first); };
+			provider.Push(new PropertyBag { ["Status"] = 3 });
+			provider.Push(new PropertyBag { ["Status"] = 4 });
 			app.Stop();
-			Assert.Equal(new[] { 1 }, first.Received.Select(b => (int)b["Status"]));
-			Assert.Equal(new[] { 1, 2 }, second.Received.Select(b => (int)b["Status"]));
+			Assert.Equal(new[] { 3 }, once.Received.Select(b => (int)b["Status"]));
+			Assert.Equal(new[] { 1, 4 }, first.Received.Select(b => (int)b["Status"]));
+			Assert.Equal(new[] { 1, 2, 3, 4 }, second.Received.Select(b => (int)b["Status"]));
 			Assert.Equal(new[] { "start", "stop" }, provider.Calls);
 			Assert.True(provider.Cancel.IsCancellationRequested);
 			app.Start();
