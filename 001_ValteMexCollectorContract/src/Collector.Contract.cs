@@ -825,6 +825,7 @@ namespace ValteMex.Collector.Contract
 		{
 			lock (SyncObject)
 			{
+				_propertiesChanged.Remove(name);
 				return _properties.Remove(name);
 			}
 		}
@@ -1090,6 +1091,7 @@ namespace ValteMex.Collector.Contract
 			Decompress();
 			InternalizeProperties();
 			PendingPropertiesFromParent = new System.Collections.Generic.List<string>(PendingPropertiesFromParent ?? new string[0]);
+			CompressOnSerialization = true;
 		}
 
 		internal void InternalizeProperties()

@@ -167,6 +167,11 @@ namespace ValteMex.Tests.Collector
 			Assert.Equal(1, entity.GetProperties().Single(p => p.Name == "Status").PreviousValue);
 			Assert.True(entity.ResolveChanges("set"));
 			Assert.False(entity.ResolveChanges("set"));
+			entity.SetPropertyValue("Status", 3);
+			entity.SetPropertyValue("Gone", 1);
+			Assert.True(entity.RemoveProperty("Gone"));
+			Assert.True(entity.ResolveChanges("remove"));
+			Assert.False(entity.IsDirty);
 			Assert.Throws<ArgumentNullException>(() => BulkEntityChangeProcessor.CollectEntityChanges(SyncReason.Periodical, "", entity));
 			Assert.Throws<ArgumentOutOfRangeException>(() => entity.GetPropertyValue<int>("Missing"));
 		}
@@ -186,8 +191,15 @@ namespace ValteMex.Tests.Collector
 			Assert.Equal(3, received.GetPropertyValue<int>("Status"));
 			Assert.Equal(3, entity.GetPropertyValue<int>("Status"));
 
+			string Sent(Entity e)
+			{
+				var text = new StringWriter();
+				using (var writer = System.Xml.XmlWriter.Create(text)) new DataContractSerializer(typeof(Entity)).WriteObject(writer, e);
+				return text.ToString();
+			}
 			foreach (var copy in new[] { entity.Clone(), received })
 			{
+				Assert.Equal(Sent(entity), Sent(copy));
 				Assert.Equal("I:7", copy.EntityIdentifier);
 				Assert.Equal(LicensingStatus.FreeIcmp, copy.LicensingStatus);
 				Assert.Equal(PollingTag.FreeIcmp, Assert.Single(copy.UnlicensedPollingTags));
