@@ -47,12 +47,14 @@ namespace ValteMex.Collector.Contract
         }
 
         /// <summary>
-        /// Uses reference identity while Equals compares by value, so two equal descriptions can
-        /// land in different hash buckets.
+        /// Hashes the identifier, the entities in order and the data, the values Equals compares.
         /// </summary>
         public override int GetHashCode()
         {
-            return base.GetHashCode();
+            int hash = DescriptionID?.GetHashCode() ?? 0;
+            foreach (var entity in Entities ?? new int[0])
+                hash = hash * 31 + entity;
+            return hash * 31 + (Data?.GetHashCode() ?? 0);
         }
 
         /// <summary>

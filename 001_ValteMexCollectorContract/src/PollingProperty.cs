@@ -25,9 +25,7 @@ namespace ValteMex.Collector.Contract
 
         public override int GetHashCode()
         {
-            // Two equal instances can have different hash codes, so hash-based collections may not
-            // treat them as the same key.
-            return base.GetHashCode();
+            return (NetObjectType?.GetHashCode() ?? 0) * 31 + (PropertyName?.GetHashCode() ?? 0);
         }
     }
 }

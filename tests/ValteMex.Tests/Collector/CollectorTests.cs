@@ -256,6 +256,13 @@ namespace ValteMex.Tests.Collector
 			Assert.NotNull(PollingDescription.Empty);
 			Assert.Equal(new PollingDescription { DescriptionID = "d3", Entities = new[] { 1, 2 }, Data = new DataContext() }, description);
 			Assert.NotEqual(new PollingDescription { DescriptionID = "d3", Entities = new[] { 2, 1 } }, description);
+			var polled = new HashSet<PollingDescription> { description, new PollingDescription { DescriptionID = "d3", Entities = new[] { 1, 2 }, Data = DataContext.Empty } };
+			Assert.Single(polled);
+			Assert.Contains(new PollingDescription { DescriptionID = "d3", Entities = new[] { 1, 2 }, Data = DataContext.Empty }, polled);
+			var properties = new Dictionary<PollingProperty, int> { [new PollingProperty("N", "Status")] = 1 };
+			properties[new PollingProperty("N", "Status")] = 2;
+			Assert.Equal(2, Assert.Single(properties).Value);
+			Assert.True(properties.ContainsKey(new PollingProperty("N", "Status")));
 			plan.CommitResultToDatabase("key", new PropertyBag[0], null);
 			Assert.Equal(new object[] { "key" }, plan.Committed);
 			Assert.Throws<ArgumentNullException>(() => new PollingEngine(1, "", "127.0.0.1"));
