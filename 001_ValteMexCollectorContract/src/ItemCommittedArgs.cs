@@ -112,9 +112,9 @@ namespace ValteMex.Collector.Contract
 					}
 					_alreadyCloned.Add(propertyName);
 				}
-				// All subscribers get the same list instance, holding every property cloned so
-				// far, not just the ones they asked for.
-				return _requestedBags;
+				// Each call gets its own list and bags, holding every property cloned so far, not
+				// just the ones asked for; the cloned values are shared.
+				return _requestedBags.Select(b => new PropertyBag(b)).ToList();
 			}
 		}
 	}

@@ -294,9 +294,11 @@ namespace ValteMex.Tests.Collector
 			Assert.Null(bags[1]["Counter"]);
 			counter.Value = 5;
 			var all = args.Bags();
-			Assert.Same(bags, all);
+			Assert.False(bags[0].ContainsKey("Status"));
 			Assert.Equal(1, all[0].GetValue<PolledCounter>("Counter").Value);
 			Assert.Equal(new object[] { 1, 2 }, all.Select(b => b["Status"]));
+			all[0]["Status"] = 9;
+			Assert.Equal(new object[] { 1, 2 }, args.Bags().Select(b => b["Status"]));
 			Assert.Throws<ArgumentNullException>(() => new ItemCommittedArgs(" ", new PropertyBag[0]));
 		}
 	}
