@@ -323,7 +323,7 @@ namespace ValteMex.Collector.Contract
 
 		public override int GetHashCode()
 		{
-			return base.GetHashCode();
+			return (Data?.GetHashCode() ?? 0) * 31 + (PrivateData?.GetHashCode() ?? 0);
 		}
 
         [System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Usage", "CA1806:DoNotIgnoreMethodResults", MessageId = "ValteMex.Collector.Contract.DataContext.Equals(ValteMex.Collector.Contract.DataContext)")]

@@ -6,8 +6,7 @@ namespace ValteMex.Collector.Contract
     {
         public bool NeedResolveChanges(Entity entity, EntityProperty property, Object value)
         {
-            // Compares the property object itself, not its Value, with the given value.
-            return !property.Equals(value);
+            return !property.EqualValue(value);
         }
     }
 }
