@@ -57,7 +57,12 @@ namespace ValteMex.Collector.Contract
         /// <param name="bag">Found entities.</param>
         protected void DataReady(ValteMex.Collector.Contract.PropertyBag bag)
 		{
-			this.consumers.ForEach(n => n.OnProcessData(bag));
+			System.Collections.Generic.List<ValteMex.Collector.Contract.IResultConsumer> current;
+			lock (consumers)
+			{
+				current = new System.Collections.Generic.List<ValteMex.Collector.Contract.IResultConsumer>(consumers);
+			}
+			current.ForEach(n => n.OnProcessData(bag));
 		}
 
         /// <summary>
@@ -318,7 +323,7 @@ namespace ValteMex.Collector.Contract
 
 		public override int GetHashCode()
 		{
-			return base.GetHashCode();
+			return (Data?.GetHashCode() ?? 0) * 31 + (PrivateData?.GetHashCode() ?? 0);
 		}
 
         [System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Usage", "CA1806:DoNotIgnoreMethodResults", MessageId = "ValteMex.Collector.Contract.DataContext.Equals(ValteMex.Collector.Contract.DataContext)")]
@@ -820,6 +825,7 @@ namespace ValteMex.Collector.Contract
 		{
 			lock (SyncObject)
 			{
+				_propertiesChanged.Remove(name);
 				return _properties.Remove(name);
 			}
 		}
@@ -1085,6 +1091,7 @@ namespace ValteMex.Collector.Contract
 			Decompress();
 			InternalizeProperties();
 			PendingPropertiesFromParent = new System.Collections.Generic.List<string>(PendingPropertiesFromParent ?? new string[0]);
+			CompressOnSerialization = true;
 		}
 
 		internal void InternalizeProperties()

@@ -42,7 +42,8 @@ namespace ValteMex.Tests.Collector
 		private class Consumer : IResultConsumer
 		{
 			public readonly List<PropertyBag> Received = new List<PropertyBag>();
-			public void OnProcessData(PropertyBag result) => Received.Add(result);
+			public Action Then;
+			public void OnProcessData(PropertyBag result) { Received.Add(result); Then?.Invoke(); }
 		}
 
 		private class Plan : PollingPlan
@@ -84,9 +85,15 @@ namespace ValteMex.Tests.Collector
 			provider.Push(new PropertyBag { ["Status"] = 1 });
 			unsubscribe.Dispose();
 			provider.Push(new PropertyBag { ["Status"] = 2 });
+			var once = new Consumer();
+			var onceSubscription = provider.Subscribe(once);
+			once.Then = () => { onceSubscription.Dispose(); provider.Subscribe(first); };
+			provider.Push(new PropertyBag { ["Status"] = 3 });
+			provider.Push(new PropertyBag { ["Status"] = 4 });
 			app.Stop();
-			Assert.Equal(new[] { 1 }, first.Received.Select(b => (int)b["Status"]));
-			Assert.Equal(new[] { 1, 2 }, second.Received.Select(b => (int)b["Status"]));
+			Assert.Equal(new[] { 3 }, once.Received.Select(b => (int)b["Status"]));
+			Assert.Equal(new[] { 1, 4 }, first.Received.Select(b => (int)b["Status"]));
+			Assert.Equal(new[] { 1, 2, 3, 4 }, second.Received.Select(b => (int)b["Status"]));
 			Assert.Equal(new[] { "start", "stop" }, provider.Calls);
 			Assert.True(provider.Cancel.IsCancellationRequested);
 			app.Start();
@@ -160,6 +167,11 @@ namespace ValteMex.Tests.Collector
 			Assert.Equal(1, entity.GetProperties().Single(p => p.Name == "Status").PreviousValue);
 			Assert.True(entity.ResolveChanges("set"));
 			Assert.False(entity.ResolveChanges("set"));
+			entity.SetPropertyValue("Status", 3);
+			entity.SetPropertyValue("Gone", 1);
+			Assert.True(entity.RemoveProperty("Gone"));
+			Assert.True(entity.ResolveChanges("remove"));
+			Assert.False(entity.IsDirty);
 			Assert.Throws<ArgumentNullException>(() => BulkEntityChangeProcessor.CollectEntityChanges(SyncReason.Periodical, "", entity));
 			Assert.Throws<ArgumentOutOfRangeException>(() => entity.GetPropertyValue<int>("Missing"));
 		}
@@ -179,8 +191,15 @@ namespace ValteMex.Tests.Collector
 			Assert.Equal(3, received.GetPropertyValue<int>("Status"));
 			Assert.Equal(3, entity.GetPropertyValue<int>("Status"));
 
+			string Sent(Entity e)
+			{
+				var text = new StringWriter();
+				using (var writer = System.Xml.XmlWriter.Create(text)) new DataContractSerializer(typeof(Entity)).WriteObject(writer, e);
+				return text.ToString();
+			}
 			foreach (var copy in new[] { entity.Clone(), received })
 			{
+				Assert.Equal(Sent(entity), Sent(copy));
 				Assert.Equal("I:7", copy.EntityIdentifier);
 				Assert.Equal(LicensingStatus.FreeIcmp, copy.LicensingStatus);
 				Assert.Equal(PollingTag.FreeIcmp, Assert.Single(copy.UnlicensedPollingTags));
@@ -237,6 +256,13 @@ namespace ValteMex.Tests.Collector
 			Assert.NotNull(PollingDescription.Empty);
 			Assert.Equal(new PollingDescription { DescriptionID = "d3", Entities = new[] { 1, 2 }, Data = new DataContext() }, description);
 			Assert.NotEqual(new PollingDescription { DescriptionID = "d3", Entities = new[] { 2, 1 } }, description);
+			var polled = new HashSet<PollingDescription> { description, new PollingDescription { DescriptionID = "d3", Entities = new[] { 1, 2 }, Data = DataContext.Empty } };
+			Assert.Single(polled);
+			Assert.Contains(new PollingDescription { DescriptionID = "d3", Entities = new[] { 1, 2 }, Data = DataContext.Empty }, polled);
+			var properties = new Dictionary<PollingProperty, int> { [new PollingProperty("N", "Status")] = 1 };
+			properties[new PollingProperty("N", "Status")] = 2;
+			Assert.Equal(2, Assert.Single(properties).Value);
+			Assert.True(properties.ContainsKey(new PollingProperty("N", "Status")));
 			plan.CommitResultToDatabase("key", new PropertyBag[0], null);
 			Assert.Equal(new object[] { "key" }, plan.Committed);
 			Assert.Throws<ArgumentNullException>(() => new PollingEngine(1, "", "127.0.0.1"));
@@ -268,9 +294,11 @@ namespace ValteMex.Tests.Collector
 			Assert.Null(bags[1]["Counter"]);
 			counter.Value = 5;
 			var all = args.Bags();
-			Assert.Same(bags, all);
+			Assert.False(bags[0].ContainsKey("Status"));
 			Assert.Equal(1, all[0].GetValue<PolledCounter>("Counter").Value);
 			Assert.Equal(new object[] { 1, 2 }, all.Select(b => b["Status"]));
+			all[0]["Status"] = 9;
+			Assert.Equal(new object[] { 1, 2 }, args.Bags().Select(b => b["Status"]));
 			Assert.Throws<ArgumentNullException>(() => new ItemCommittedArgs(" ", new PropertyBag[0]));
 		}
 	}
