@@ -186,14 +186,12 @@ namespace ValteMex.Collector.Contract
             if (processedEntity == null) { throw new System.ArgumentNullException(nameof(processedEntity)); }
 
             var changes = CollectResolvedChanges(reason, new[] { processedEntity });
-            var eventsArg = CreateEventEntityChangedArgsList(reason, defaultSyncReason, changes);
-
-            return eventsArg;
+            return CreateEventEntityChangedArgsList(reason, defaultSyncReason, changes);
         }
 
         private static System.Collections.Generic.List<(Entity, EntityChangeSet)> CollectResolvedChanges(string reason, System.Collections.Generic.IEnumerable<Entity> processedEntities)
         {
-            var changes = processedEntities
+            return processedEntities
                .Select(e =>
                {
                    // get a change set for each entity
@@ -201,7 +199,6 @@ namespace ValteMex.Collector.Contract
                    return (entity: e, csData);
                })
                .ToList();
-            return changes;
         }
 
         private static System.Collections.Generic.List<ValteMex.Collector.Contract.EventEntityChangedArgs> CreateEventEntityChangedArgsList(string reason, ValteMex.Collector.Contract.SyncReason defaultSyncReason, System.Collections.Generic.List<(Entity, EntityChangeSet)> changes)
@@ -845,8 +842,7 @@ namespace ValteMex.Collector.Contract
 						serializer.WriteObject(stream, this);
 						stream.Position = 0;
 
-						var e = (ValteMex.Collector.Contract.Entity)serializer.ReadObject(stream);
-						return e;
+						return (ValteMex.Collector.Contract.Entity)serializer.ReadObject(stream);
 					}
 				}
 				finally
