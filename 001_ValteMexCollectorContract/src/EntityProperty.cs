@@ -220,8 +220,8 @@ namespace ValteMex.Collector.Contract
 
 
 				// When the incoming value is null the current value is compared against null.
-				Object valueToCompare2 = value != null ? _value : value;
-				if (valueAsComparable.CompareTo(valueToCompare2) == 0)
+				Object otherValue = value != null ? _value : value;
+				if (valueAsComparable.CompareTo(otherValue) == 0)
 					return true;
 
 				return false;
