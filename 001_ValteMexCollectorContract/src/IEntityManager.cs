@@ -22,7 +22,7 @@ namespace ValteMex.Collector.Contract
         Entity TryGetEntity(string entityIdentitier);
 
         /// <summary>
-        /// Follows the same parameter spelling as TryGetEntity.
+        /// Gets the child entities of the entity with the specified identifier.
         /// </summary>
         List<Entity> GetChildEntities(string entityIdentitier);
     }
