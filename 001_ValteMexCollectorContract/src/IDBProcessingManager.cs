@@ -25,7 +25,7 @@ namespace ValteMex.Collector.Contract
         /// Enqueues the specified result for the database processing.
         /// </summary>
         /// <param name="customCollectionKey">Correspond to ProcessingPlan ClassName.InstanceId</param>
-        /// <exception cref="ValteMex.Collector.Contract.DataContextMissingException">
+        /// <exception cref="ValteMex.Collector.Contract.MissingDataContextException">
         /// Data context was not stored in the bag while multiple-sharing of the collection bag
         /// (owned by multiple <see cref="T:ValteMex.Collector.Contract.PollingPlan" />).
         /// Please refer to <see cref="M:ValteMex.Collector.Contract.IDBProcessingManager.CreatePropertyBag" />;
