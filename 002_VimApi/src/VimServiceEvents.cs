@@ -3,30 +3,30 @@ namespace VimApi {
     
     public partial class VimService {
         
-        private ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompletedEventHandler vb;
-        private UnmountForceMountedVmfsVolumeCompletedEventHandler vd;
-        private RescanHbaCompletedEventHandler ve;
-        private RescanAllHbaCompletedEventHandler vf;
-        private UpdateSoftwareInternetScsiEnabledCompletedEventHandler vg;
-        private UpdateInternetScsiDiscoveryPropertiesCompletedEventHandler vh;
-        private UpdateInternetScsiAuthenticationPropertiesCompletedEventHandler vi;
-        private UpdateInternetScsiDigestPropertiesCompletedEventHandler vj;
-        private UpdateInternetScsiAdvancedOptionsCompletedEventHandler vk;
-        private UpdateInternetScsiIPPropertiesCompletedEventHandler vl;
-        private UpdateInternetScsiNameCompletedEventHandler vn;
-        private UpdateInternetScsiAliasCompletedEventHandler vo;
-        private AddInternetScsiSendTargetsCompletedEventHandler vp;
-        private RemoveInternetScsiSendTargetsCompletedEventHandler vq;
-        private AddInternetScsiStaticTargetsCompletedEventHandler vr;
-        private RemoveInternetScsiStaticTargetsCompletedEventHandler vs;
-        private EnableMultipathPathCompletedEventHandler vt;
-        private DisableMultipathPathCompletedEventHandler vu;
-        private SetMultipathLunPolicyCompletedEventHandler vv;
-        private QueryPathSelectionPolicyOptionsCompletedEventHandler vw;
-        private QueryStorageArrayTypePolicyOptionsCompletedEventHandler vx;
-        private UpdateScsiLunDisplayNameCompletedEventHandler vy;
-        private DetachScsiLunCompletedEventHandler vz;
-        private DetachScsiLunEx_TaskCompletedEventHandler wa;
+        private ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompletedEventHandler ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompletedEvent;
+        private UnmountForceMountedVmfsVolumeCompletedEventHandler UnmountForceMountedVmfsVolumeCompletedEvent;
+        private RescanHbaCompletedEventHandler RescanHbaCompletedEvent;
+        private RescanAllHbaCompletedEventHandler RescanAllHbaCompletedEvent;
+        private UpdateSoftwareInternetScsiEnabledCompletedEventHandler UpdateSoftwareInternetScsiEnabledCompletedEvent;
+        private UpdateInternetScsiDiscoveryPropertiesCompletedEventHandler UpdateInternetScsiDiscoveryPropertiesCompletedEvent;
+        private UpdateInternetScsiAuthenticationPropertiesCompletedEventHandler UpdateInternetScsiAuthenticationPropertiesCompletedEvent;
+        private UpdateInternetScsiDigestPropertiesCompletedEventHandler UpdateInternetScsiDigestPropertiesCompletedEvent;
+        private UpdateInternetScsiAdvancedOptionsCompletedEventHandler UpdateInternetScsiAdvancedOptionsCompletedEvent;
+        private UpdateInternetScsiIPPropertiesCompletedEventHandler UpdateInternetScsiIPPropertiesCompletedEvent;
+        private UpdateInternetScsiNameCompletedEventHandler UpdateInternetScsiNameCompletedEvent;
+        private UpdateInternetScsiAliasCompletedEventHandler UpdateInternetScsiAliasCompletedEvent;
+        private AddInternetScsiSendTargetsCompletedEventHandler AddInternetScsiSendTargetsCompletedEvent;
+        private RemoveInternetScsiSendTargetsCompletedEventHandler RemoveInternetScsiSendTargetsCompletedEvent;
+        private AddInternetScsiStaticTargetsCompletedEventHandler AddInternetScsiStaticTargetsCompletedEvent;
+        private RemoveInternetScsiStaticTargetsCompletedEventHandler RemoveInternetScsiStaticTargetsCompletedEvent;
+        private EnableMultipathPathCompletedEventHandler EnableMultipathPathCompletedEvent;
+        private DisableMultipathPathCompletedEventHandler DisableMultipathPathCompletedEvent;
+        private SetMultipathLunPolicyCompletedEventHandler SetMultipathLunPolicyCompletedEvent;
+        private QueryPathSelectionPolicyOptionsCompletedEventHandler QueryPathSelectionPolicyOptionsCompletedEvent;
+        private QueryStorageArrayTypePolicyOptionsCompletedEventHandler QueryStorageArrayTypePolicyOptionsCompletedEvent;
+        private UpdateScsiLunDisplayNameCompletedEventHandler UpdateScsiLunDisplayNameCompletedEvent;
+        private DetachScsiLunCompletedEventHandler DetachScsiLunCompletedEvent;
+        private DetachScsiLunEx_TaskCompletedEventHandler DetachScsiLunEx_TaskCompletedEvent;
     }
     
     public delegate void SearchDatastore_TaskCompletedEventHandler(object sender, AsyncCompletedEventArgs e);

@@ -16,7 +16,7 @@ namespace VimApi {
             add {
                 // The first read happens outside the loop. Every later attempt starts from what
                 // CompareExchange reported, so no second field read is needed per retry.
-                ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompletedEventHandler current = this.vb;
+                ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompletedEventHandler current = this.ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompletedEvent;
                 ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
@@ -29,7 +29,7 @@ namespace VimApi {
                     // that equals the snapshot, the write happened. Otherwise another thread
                     // changed the field first, and the loop retries against that newer value so
                     // its change is not lost.
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vb, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -38,7 +38,7 @@ namespace VimApi {
             remove {
                 // Removal mirrors addition: a reference-compared swap that retries until no other
                 // thread has replaced the list in between.
-                ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompletedEventHandler current = this.vb;
+                ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompletedEventHandler current = this.ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompletedEvent;
                 ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
@@ -46,7 +46,7 @@ namespace VimApi {
                     // null or not subscribed, the same list comes back and the exchange writes
                     // back what was already there. Removing the only handler leaves null.
                     ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompletedEventHandler updated = ((ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vb, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.ResolveMultipleUnresolvedVmfsVolumesEx_TaskCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -58,26 +58,26 @@ namespace VimApi {
         /// </summary>
         public event UnmountForceMountedVmfsVolumeCompletedEventHandler UnmountForceMountedVmfsVolumeCompleted {
             add {
-                UnmountForceMountedVmfsVolumeCompletedEventHandler current = this.vd;
+                UnmountForceMountedVmfsVolumeCompletedEventHandler current = this.UnmountForceMountedVmfsVolumeCompletedEvent;
                 UnmountForceMountedVmfsVolumeCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     // The cast is needed because Combine is typed on the base Delegate class. It
                     // cannot fail, because both operands have this event's handler type.
                     UnmountForceMountedVmfsVolumeCompletedEventHandler updated = ((UnmountForceMountedVmfsVolumeCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vd, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UnmountForceMountedVmfsVolumeCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // Unsubscribing a handler that was never added leaves the subscription list untouched
             // rather than throwing.
             remove {
-                UnmountForceMountedVmfsVolumeCompletedEventHandler current = this.vd;
+                UnmountForceMountedVmfsVolumeCompletedEventHandler current = this.UnmountForceMountedVmfsVolumeCompletedEvent;
                 UnmountForceMountedVmfsVolumeCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UnmountForceMountedVmfsVolumeCompletedEventHandler updated = ((UnmountForceMountedVmfsVolumeCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vd, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UnmountForceMountedVmfsVolumeCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -89,26 +89,26 @@ namespace VimApi {
         /// </summary>
         public event RescanHbaCompletedEventHandler RescanHbaCompleted {
             add {
-                RescanHbaCompletedEventHandler current = this.ve;
+                RescanHbaCompletedEventHandler current = this.RescanHbaCompletedEvent;
                 RescanHbaCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     RescanHbaCompletedEventHandler updated = ((RescanHbaCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
                     // On contention, updated is discarded and rebuilt from the newer list on the
                     // next pass, so the work repeats but no subscription is dropped.
-                    current = System.Threading.Interlocked.CompareExchange(ref this.ve, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.RescanHbaCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // After the last handler is removed the field returns to null, the same state as
             // before any subscription.
             remove {
-                RescanHbaCompletedEventHandler current = this.ve;
+                RescanHbaCompletedEventHandler current = this.RescanHbaCompletedEvent;
                 RescanHbaCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     RescanHbaCompletedEventHandler updated = ((RescanHbaCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.ve, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.RescanHbaCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -120,26 +120,26 @@ namespace VimApi {
         /// </summary>
         public event RescanAllHbaCompletedEventHandler RescanAllHbaCompleted {
             add {
-                RescanAllHbaCompletedEventHandler current = this.vf;
+                RescanAllHbaCompletedEventHandler current = this.RescanAllHbaCompletedEvent;
                 RescanAllHbaCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     // Combine appends value after existing handlers, so handlers run in
                     // subscription order when the list is invoked.
                     RescanAllHbaCompletedEventHandler updated = ((RescanAllHbaCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vf, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.RescanAllHbaCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // If two threads remove the same single handler at once, one removal succeeds and the
             // other finds it already gone and writes an unchanged list.
             remove {
-                RescanAllHbaCompletedEventHandler current = this.vf;
+                RescanAllHbaCompletedEventHandler current = this.RescanAllHbaCompletedEvent;
                 RescanAllHbaCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     RescanAllHbaCompletedEventHandler updated = ((RescanAllHbaCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vf, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.RescanAllHbaCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -151,24 +151,24 @@ namespace VimApi {
         /// </summary>
         public event UpdateSoftwareInternetScsiEnabledCompletedEventHandler UpdateSoftwareInternetScsiEnabledCompleted {
             add {
-                UpdateSoftwareInternetScsiEnabledCompletedEventHandler current = this.vg;
+                UpdateSoftwareInternetScsiEnabledCompletedEventHandler current = this.UpdateSoftwareInternetScsiEnabledCompletedEvent;
                 UpdateSoftwareInternetScsiEnabledCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateSoftwareInternetScsiEnabledCompletedEventHandler updated = ((UpdateSoftwareInternetScsiEnabledCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vg, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateSoftwareInternetScsiEnabledCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // Removal recomputes from the freshest list on each retry, so a handler added
             // concurrently by another thread survives this removal.
             remove {
-                UpdateSoftwareInternetScsiEnabledCompletedEventHandler current = this.vg;
+                UpdateSoftwareInternetScsiEnabledCompletedEventHandler current = this.UpdateSoftwareInternetScsiEnabledCompletedEvent;
                 UpdateSoftwareInternetScsiEnabledCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateSoftwareInternetScsiEnabledCompletedEventHandler updated = ((UpdateSoftwareInternetScsiEnabledCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vg, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateSoftwareInternetScsiEnabledCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -180,25 +180,25 @@ namespace VimApi {
         /// </summary>
         public event UpdateInternetScsiDiscoveryPropertiesCompletedEventHandler UpdateInternetScsiDiscoveryPropertiesCompleted {
             add {
-                UpdateInternetScsiDiscoveryPropertiesCompletedEventHandler current = this.vh;
+                UpdateInternetScsiDiscoveryPropertiesCompletedEventHandler current = this.UpdateInternetScsiDiscoveryPropertiesCompletedEvent;
                 UpdateInternetScsiDiscoveryPropertiesCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateInternetScsiDiscoveryPropertiesCompletedEventHandler updated = ((UpdateInternetScsiDiscoveryPropertiesCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
                     // The swap succeeds only while the field still references the snapshot. Any
                     // intervening write means at least one more pass.
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vh, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateInternetScsiDiscoveryPropertiesCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // Null or absent handlers make this removal a harmless no-op.
             remove {
-                UpdateInternetScsiDiscoveryPropertiesCompletedEventHandler current = this.vh;
+                UpdateInternetScsiDiscoveryPropertiesCompletedEventHandler current = this.UpdateInternetScsiDiscoveryPropertiesCompletedEvent;
                 UpdateInternetScsiDiscoveryPropertiesCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateInternetScsiDiscoveryPropertiesCompletedEventHandler updated = ((UpdateInternetScsiDiscoveryPropertiesCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vh, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateInternetScsiDiscoveryPropertiesCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -210,24 +210,24 @@ namespace VimApi {
         /// </summary>
         public event UpdateInternetScsiAuthenticationPropertiesCompletedEventHandler UpdateInternetScsiAuthenticationPropertiesCompleted {
             add {
-                UpdateInternetScsiAuthenticationPropertiesCompletedEventHandler current = this.vi;
+                UpdateInternetScsiAuthenticationPropertiesCompletedEventHandler current = this.UpdateInternetScsiAuthenticationPropertiesCompletedEvent;
                 UpdateInternetScsiAuthenticationPropertiesCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateInternetScsiAuthenticationPropertiesCompletedEventHandler updated = ((UpdateInternetScsiAuthenticationPropertiesCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vi, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateInternetScsiAuthenticationPropertiesCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // Unsubscribe under contention loops until its own removal is published on top of the
             // latest list.
             remove {
-                UpdateInternetScsiAuthenticationPropertiesCompletedEventHandler current = this.vi;
+                UpdateInternetScsiAuthenticationPropertiesCompletedEventHandler current = this.UpdateInternetScsiAuthenticationPropertiesCompletedEvent;
                 UpdateInternetScsiAuthenticationPropertiesCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateInternetScsiAuthenticationPropertiesCompletedEventHandler updated = ((UpdateInternetScsiAuthenticationPropertiesCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vi, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateInternetScsiAuthenticationPropertiesCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -239,24 +239,24 @@ namespace VimApi {
         /// </summary>
         public event UpdateInternetScsiDigestPropertiesCompletedEventHandler UpdateInternetScsiDigestPropertiesCompleted {
             add {
-                UpdateInternetScsiDigestPropertiesCompletedEventHandler current = this.vj;
+                UpdateInternetScsiDigestPropertiesCompletedEventHandler current = this.UpdateInternetScsiDigestPropertiesCompletedEvent;
                 UpdateInternetScsiDigestPropertiesCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateInternetScsiDigestPropertiesCompletedEventHandler updated = ((UpdateInternetScsiDigestPropertiesCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
                     // A snapshot of null is valid. The first subscriber's Combine simply yields
                     // value itself.
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vj, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateInternetScsiDigestPropertiesCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             remove {
-                UpdateInternetScsiDigestPropertiesCompletedEventHandler current = this.vj;
+                UpdateInternetScsiDigestPropertiesCompletedEventHandler current = this.UpdateInternetScsiDigestPropertiesCompletedEvent;
                 UpdateInternetScsiDigestPropertiesCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateInternetScsiDigestPropertiesCompletedEventHandler updated = ((UpdateInternetScsiDigestPropertiesCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vj, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateInternetScsiDigestPropertiesCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -267,24 +267,24 @@ namespace VimApi {
         /// </summary>
         public event UpdateInternetScsiAdvancedOptionsCompletedEventHandler UpdateInternetScsiAdvancedOptionsCompleted {
             add {
-                UpdateInternetScsiAdvancedOptionsCompletedEventHandler current = this.vk;
+                UpdateInternetScsiAdvancedOptionsCompletedEventHandler current = this.UpdateInternetScsiAdvancedOptionsCompletedEvent;
                 UpdateInternetScsiAdvancedOptionsCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateInternetScsiAdvancedOptionsCompletedEventHandler updated = ((UpdateInternetScsiAdvancedOptionsCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vk, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateInternetScsiAdvancedOptionsCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // Removing an unknown handler returns the current list, so the loop exits after one
             // exchange.
             remove {
-                UpdateInternetScsiAdvancedOptionsCompletedEventHandler current = this.vk;
+                UpdateInternetScsiAdvancedOptionsCompletedEventHandler current = this.UpdateInternetScsiAdvancedOptionsCompletedEvent;
                 UpdateInternetScsiAdvancedOptionsCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateInternetScsiAdvancedOptionsCompletedEventHandler updated = ((UpdateInternetScsiAdvancedOptionsCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vk, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateInternetScsiAdvancedOptionsCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -296,24 +296,24 @@ namespace VimApi {
         /// </summary>
         public event UpdateInternetScsiIPPropertiesCompletedEventHandler UpdateInternetScsiIPPropertiesCompleted {
             add {
-                UpdateInternetScsiIPPropertiesCompletedEventHandler current = this.vl;
+                UpdateInternetScsiIPPropertiesCompletedEventHandler current = this.UpdateInternetScsiIPPropertiesCompletedEvent;
                 UpdateInternetScsiIPPropertiesCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateInternetScsiIPPropertiesCompletedEventHandler updated = ((UpdateInternetScsiIPPropertiesCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vl, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateInternetScsiIPPropertiesCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // The loop guarantees this removal is applied to whatever list is current at the
             // moment the swap lands.
             remove {
-                UpdateInternetScsiIPPropertiesCompletedEventHandler current = this.vl;
+                UpdateInternetScsiIPPropertiesCompletedEventHandler current = this.UpdateInternetScsiIPPropertiesCompletedEvent;
                 UpdateInternetScsiIPPropertiesCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateInternetScsiIPPropertiesCompletedEventHandler updated = ((UpdateInternetScsiIPPropertiesCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vl, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateInternetScsiIPPropertiesCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -325,23 +325,23 @@ namespace VimApi {
         /// </summary>
         public event UpdateInternetScsiNameCompletedEventHandler UpdateInternetScsiNameCompleted {
             add {
-                UpdateInternetScsiNameCompletedEventHandler current = this.vn;
+                UpdateInternetScsiNameCompletedEventHandler current = this.UpdateInternetScsiNameCompletedEvent;
                 UpdateInternetScsiNameCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateInternetScsiNameCompletedEventHandler updated = ((UpdateInternetScsiNameCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vn, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateInternetScsiNameCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // Each call removes at most one registration of value.
             remove {
-                UpdateInternetScsiNameCompletedEventHandler current = this.vn;
+                UpdateInternetScsiNameCompletedEventHandler current = this.UpdateInternetScsiNameCompletedEvent;
                 UpdateInternetScsiNameCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateInternetScsiNameCompletedEventHandler updated = ((UpdateInternetScsiNameCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vn, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateInternetScsiNameCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -353,23 +353,23 @@ namespace VimApi {
         /// </summary>
         public event UpdateInternetScsiAliasCompletedEventHandler UpdateInternetScsiAliasCompleted {
             add {
-                UpdateInternetScsiAliasCompletedEventHandler current = this.vo;
+                UpdateInternetScsiAliasCompletedEventHandler current = this.UpdateInternetScsiAliasCompletedEvent;
                 UpdateInternetScsiAliasCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateInternetScsiAliasCompletedEventHandler updated = ((UpdateInternetScsiAliasCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vo, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateInternetScsiAliasCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // Removal falls back to null once no handlers remain.
             remove {
-                UpdateInternetScsiAliasCompletedEventHandler current = this.vo;
+                UpdateInternetScsiAliasCompletedEventHandler current = this.UpdateInternetScsiAliasCompletedEvent;
                 UpdateInternetScsiAliasCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateInternetScsiAliasCompletedEventHandler updated = ((UpdateInternetScsiAliasCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vo, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateInternetScsiAliasCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -381,23 +381,23 @@ namespace VimApi {
         /// </summary>
         public event AddInternetScsiSendTargetsCompletedEventHandler AddInternetScsiSendTargetsCompleted {
             add {
-                AddInternetScsiSendTargetsCompletedEventHandler current = this.vp;
+                AddInternetScsiSendTargetsCompletedEventHandler current = this.AddInternetScsiSendTargetsCompletedEvent;
                 AddInternetScsiSendTargetsCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     AddInternetScsiSendTargetsCompletedEventHandler updated = ((AddInternetScsiSendTargetsCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vp, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.AddInternetScsiSendTargetsCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // Retries rebuild the reduced list from the newer value, not from the stale snapshot.
             remove {
-                AddInternetScsiSendTargetsCompletedEventHandler current = this.vp;
+                AddInternetScsiSendTargetsCompletedEventHandler current = this.AddInternetScsiSendTargetsCompletedEvent;
                 AddInternetScsiSendTargetsCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     AddInternetScsiSendTargetsCompletedEventHandler updated = ((AddInternetScsiSendTargetsCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vp, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.AddInternetScsiSendTargetsCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -408,23 +408,23 @@ namespace VimApi {
         /// </summary>
         public event RemoveInternetScsiSendTargetsCompletedEventHandler RemoveInternetScsiSendTargetsCompleted {
             add {
-                RemoveInternetScsiSendTargetsCompletedEventHandler current = this.vq;
+                RemoveInternetScsiSendTargetsCompletedEventHandler current = this.RemoveInternetScsiSendTargetsCompletedEvent;
                 RemoveInternetScsiSendTargetsCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     RemoveInternetScsiSendTargetsCompletedEventHandler updated = ((RemoveInternetScsiSendTargetsCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vq, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.RemoveInternetScsiSendTargetsCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // Unsubscribing an absent or null handler changes nothing.
             remove {
-                RemoveInternetScsiSendTargetsCompletedEventHandler current = this.vq;
+                RemoveInternetScsiSendTargetsCompletedEventHandler current = this.RemoveInternetScsiSendTargetsCompletedEvent;
                 RemoveInternetScsiSendTargetsCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     RemoveInternetScsiSendTargetsCompletedEventHandler updated = ((RemoveInternetScsiSendTargetsCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vq, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.RemoveInternetScsiSendTargetsCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -436,23 +436,23 @@ namespace VimApi {
         /// </summary>
         public event AddInternetScsiStaticTargetsCompletedEventHandler AddInternetScsiStaticTargetsCompleted {
             add {
-                AddInternetScsiStaticTargetsCompletedEventHandler current = this.vr;
+                AddInternetScsiStaticTargetsCompletedEventHandler current = this.AddInternetScsiStaticTargetsCompletedEvent;
                 AddInternetScsiStaticTargetsCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     AddInternetScsiStaticTargetsCompletedEventHandler updated = ((AddInternetScsiStaticTargetsCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vr, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.AddInternetScsiStaticTargetsCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // Removal takes out the last matching registration only.
             remove {
-                AddInternetScsiStaticTargetsCompletedEventHandler current = this.vr;
+                AddInternetScsiStaticTargetsCompletedEventHandler current = this.AddInternetScsiStaticTargetsCompletedEvent;
                 AddInternetScsiStaticTargetsCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     AddInternetScsiStaticTargetsCompletedEventHandler updated = ((AddInternetScsiStaticTargetsCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vr, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.AddInternetScsiStaticTargetsCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -464,23 +464,23 @@ namespace VimApi {
         /// </summary>
         public event RemoveInternetScsiStaticTargetsCompletedEventHandler RemoveInternetScsiStaticTargetsCompleted {
             add {
-                RemoveInternetScsiStaticTargetsCompletedEventHandler current = this.vs;
+                RemoveInternetScsiStaticTargetsCompletedEventHandler current = this.RemoveInternetScsiStaticTargetsCompletedEvent;
                 RemoveInternetScsiStaticTargetsCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     RemoveInternetScsiStaticTargetsCompletedEventHandler updated = ((RemoveInternetScsiStaticTargetsCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vs, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.RemoveInternetScsiStaticTargetsCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // An empty result leaves the field null.
             remove {
-                RemoveInternetScsiStaticTargetsCompletedEventHandler current = this.vs;
+                RemoveInternetScsiStaticTargetsCompletedEventHandler current = this.RemoveInternetScsiStaticTargetsCompletedEvent;
                 RemoveInternetScsiStaticTargetsCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     RemoveInternetScsiStaticTargetsCompletedEventHandler updated = ((RemoveInternetScsiStaticTargetsCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vs, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.RemoveInternetScsiStaticTargetsCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -492,23 +492,23 @@ namespace VimApi {
         /// </summary>
         public event EnableMultipathPathCompletedEventHandler EnableMultipathPathCompleted {
             add {
-                EnableMultipathPathCompletedEventHandler current = this.vt;
+                EnableMultipathPathCompletedEventHandler current = this.EnableMultipathPathCompletedEvent;
                 EnableMultipathPathCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     EnableMultipathPathCompletedEventHandler updated = ((EnableMultipathPathCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vt, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.EnableMultipathPathCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // Concurrent removals of distinct handlers both succeed, one after the other's retry.
             remove {
-                EnableMultipathPathCompletedEventHandler current = this.vt;
+                EnableMultipathPathCompletedEventHandler current = this.EnableMultipathPathCompletedEvent;
                 EnableMultipathPathCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     EnableMultipathPathCompletedEventHandler updated = ((EnableMultipathPathCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vt, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.EnableMultipathPathCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -519,23 +519,23 @@ namespace VimApi {
         /// </summary>
         public event DisableMultipathPathCompletedEventHandler DisableMultipathPathCompleted {
             add {
-                DisableMultipathPathCompletedEventHandler current = this.vu;
+                DisableMultipathPathCompletedEventHandler current = this.DisableMultipathPathCompletedEvent;
                 DisableMultipathPathCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     DisableMultipathPathCompletedEventHandler updated = ((DisableMultipathPathCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vu, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.DisableMultipathPathCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // A handler that is not present yields the unchanged list and ends the loop.
             remove {
-                DisableMultipathPathCompletedEventHandler current = this.vu;
+                DisableMultipathPathCompletedEventHandler current = this.DisableMultipathPathCompletedEvent;
                 DisableMultipathPathCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     DisableMultipathPathCompletedEventHandler updated = ((DisableMultipathPathCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vu, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.DisableMultipathPathCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -546,23 +546,23 @@ namespace VimApi {
         /// </summary>
         public event SetMultipathLunPolicyCompletedEventHandler SetMultipathLunPolicyCompleted {
             add {
-                SetMultipathLunPolicyCompletedEventHandler current = this.vv;
+                SetMultipathLunPolicyCompletedEventHandler current = this.SetMultipathLunPolicyCompletedEvent;
                 SetMultipathLunPolicyCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     SetMultipathLunPolicyCompletedEventHandler updated = ((SetMultipathLunPolicyCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vv, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.SetMultipathLunPolicyCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // Only one registration of value is removed per call.
             remove {
-                SetMultipathLunPolicyCompletedEventHandler current = this.vv;
+                SetMultipathLunPolicyCompletedEventHandler current = this.SetMultipathLunPolicyCompletedEvent;
                 SetMultipathLunPolicyCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     SetMultipathLunPolicyCompletedEventHandler updated = ((SetMultipathLunPolicyCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vv, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.SetMultipathLunPolicyCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -574,23 +574,23 @@ namespace VimApi {
         /// </summary>
         public event QueryPathSelectionPolicyOptionsCompletedEventHandler QueryPathSelectionPolicyOptionsCompleted {
             add {
-                QueryPathSelectionPolicyOptionsCompletedEventHandler current = this.vw;
+                QueryPathSelectionPolicyOptionsCompletedEventHandler current = this.QueryPathSelectionPolicyOptionsCompletedEvent;
                 QueryPathSelectionPolicyOptionsCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     QueryPathSelectionPolicyOptionsCompletedEventHandler updated = ((QueryPathSelectionPolicyOptionsCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vw, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.QueryPathSelectionPolicyOptionsCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // Concurrent adds are preserved because each retry starts from the latest list.
             remove {
-                QueryPathSelectionPolicyOptionsCompletedEventHandler current = this.vw;
+                QueryPathSelectionPolicyOptionsCompletedEventHandler current = this.QueryPathSelectionPolicyOptionsCompletedEvent;
                 QueryPathSelectionPolicyOptionsCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     QueryPathSelectionPolicyOptionsCompletedEventHandler updated = ((QueryPathSelectionPolicyOptionsCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vw, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.QueryPathSelectionPolicyOptionsCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -601,23 +601,23 @@ namespace VimApi {
         /// </summary>
         public event QueryStorageArrayTypePolicyOptionsCompletedEventHandler QueryStorageArrayTypePolicyOptionsCompleted {
             add {
-                QueryStorageArrayTypePolicyOptionsCompletedEventHandler current = this.vx;
+                QueryStorageArrayTypePolicyOptionsCompletedEventHandler current = this.QueryStorageArrayTypePolicyOptionsCompletedEvent;
                 QueryStorageArrayTypePolicyOptionsCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     QueryStorageArrayTypePolicyOptionsCompletedEventHandler updated = ((QueryStorageArrayTypePolicyOptionsCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vx, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.QueryStorageArrayTypePolicyOptionsCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // Removing the final handler resets the field to null.
             remove {
-                QueryStorageArrayTypePolicyOptionsCompletedEventHandler current = this.vx;
+                QueryStorageArrayTypePolicyOptionsCompletedEventHandler current = this.QueryStorageArrayTypePolicyOptionsCompletedEvent;
                 QueryStorageArrayTypePolicyOptionsCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     QueryStorageArrayTypePolicyOptionsCompletedEventHandler updated = ((QueryStorageArrayTypePolicyOptionsCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vx, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.QueryStorageArrayTypePolicyOptionsCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -628,23 +628,23 @@ namespace VimApi {
         /// </summary>
         public event UpdateScsiLunDisplayNameCompletedEventHandler UpdateScsiLunDisplayNameCompleted {
             add {
-                UpdateScsiLunDisplayNameCompletedEventHandler current = this.vy;
+                UpdateScsiLunDisplayNameCompletedEventHandler current = this.UpdateScsiLunDisplayNameCompletedEvent;
                 UpdateScsiLunDisplayNameCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateScsiLunDisplayNameCompletedEventHandler updated = ((UpdateScsiLunDisplayNameCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vy, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateScsiLunDisplayNameCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // Absent or null handlers leave the list untouched.
             remove {
-                UpdateScsiLunDisplayNameCompletedEventHandler current = this.vy;
+                UpdateScsiLunDisplayNameCompletedEventHandler current = this.UpdateScsiLunDisplayNameCompletedEvent;
                 UpdateScsiLunDisplayNameCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     UpdateScsiLunDisplayNameCompletedEventHandler updated = ((UpdateScsiLunDisplayNameCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vy, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.UpdateScsiLunDisplayNameCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -655,23 +655,23 @@ namespace VimApi {
         /// </summary>
         public event DetachScsiLunCompletedEventHandler DetachScsiLunCompleted {
             add {
-                DetachScsiLunCompletedEventHandler current = this.vz;
+                DetachScsiLunCompletedEventHandler current = this.DetachScsiLunCompletedEvent;
                 DetachScsiLunCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     DetachScsiLunCompletedEventHandler updated = ((DetachScsiLunCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vz, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.DetachScsiLunCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // Each removal drops at most one matching registration.
             remove {
-                DetachScsiLunCompletedEventHandler current = this.vz;
+                DetachScsiLunCompletedEventHandler current = this.DetachScsiLunCompletedEvent;
                 DetachScsiLunCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     DetachScsiLunCompletedEventHandler updated = ((DetachScsiLunCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.vz, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.DetachScsiLunCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
@@ -683,23 +683,23 @@ namespace VimApi {
         /// </summary>
         public event DetachScsiLunEx_TaskCompletedEventHandler DetachScsiLunEx_TaskCompleted {
             add {
-                DetachScsiLunEx_TaskCompletedEventHandler current = this.wa;
+                DetachScsiLunEx_TaskCompletedEventHandler current = this.DetachScsiLunEx_TaskCompletedEvent;
                 DetachScsiLunEx_TaskCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     DetachScsiLunEx_TaskCompletedEventHandler updated = ((DetachScsiLunEx_TaskCompletedEventHandler)(System.Delegate.Combine(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.wa, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.DetachScsiLunEx_TaskCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
             // When no handlers remain after removal, the field holds null again.
             remove {
-                DetachScsiLunEx_TaskCompletedEventHandler current = this.wa;
+                DetachScsiLunEx_TaskCompletedEventHandler current = this.DetachScsiLunEx_TaskCompletedEvent;
                 DetachScsiLunEx_TaskCompletedEventHandler snapshot;
                 do {
                     snapshot = current;
                     DetachScsiLunEx_TaskCompletedEventHandler updated = ((DetachScsiLunEx_TaskCompletedEventHandler)(System.Delegate.Remove(snapshot, value)));
-                    current = System.Threading.Interlocked.CompareExchange(ref this.wa, updated, snapshot);
+                    current = System.Threading.Interlocked.CompareExchange(ref this.DetachScsiLunEx_TaskCompletedEvent, updated, snapshot);
                 }
                 while ((current != snapshot));
             }
