@@ -820,13 +820,11 @@ Public Class MacroParser
 						If value Is Nothing Then value = netObjectDataSetForCustomTable.GetFieldValue(ExpressAlias(rhs))
 						
 						If Not value Is Nothing Then
-							Dim formattedValue As Object = CType(value, Object)
-							
 							If CalledBySQLMacro Then
-								If IsDBNull(formattedValue) Then
+								If IsDBNull(value) Then
 									Return String.Empty
 								Else
-									Return formattedValue.ToString()
+									Return value.ToString()
 								End If
 							Else
 								If String.IsNullOrEmpty(Alias_CMD) Then
@@ -859,7 +857,7 @@ Public Class MacroParser
 				"Else 'https://' + ServerName + ':' + CAST(Port AS nvarchar) End AS SiteAddress " & _
 				"FROM Websites WHERE Type = 'primary'"
 			
-			Dim ds As NetObjectDataSet = mNetObjectDataSets(SQL.ToString(), MyDBConnection, Nothing)
+			Dim ds As NetObjectDataSet = mNetObjectDataSets(SQL, MyDBConnection, Nothing)
 			
 			If String.IsNullOrEmpty(ObjectType) Or String.IsNullOrEmpty(ObjectId) Then
 				' Historical reason for the weird logic
@@ -924,7 +922,7 @@ Public Class MacroParser
 		Dim result As String = ""
 		Using myCommand As SqlCommand = SqlHelper.GetTextCommand(query)
 			If Not [params] Is Nothing Then myCommand.Parameters.AddRange([params])
-			Using dr As IDataReader = DirectCast(ValteMex.Orion.Common.SqlHelper.ExecuteReader(myCommand, MyDBConnection, Nothing), IDataReader)
+			Using dr As IDataReader = ValteMex.Orion.Common.SqlHelper.ExecuteReader(myCommand, MyDBConnection, Nothing)
 				If dr.Read() Then
 					result = Convert.ToString(dr.GetValue(dr.GetOrdinal(propertyName)))
 				End If
@@ -941,7 +939,7 @@ Public Class MacroParser
 		If Not MyDBConnection Is Nothing Then
 			Using myCommand As SqlCommand = SqlHelper.GetTextCommand(SQL)
 				Try
-					Using dr As IDataReader = DirectCast(ValteMex.Orion.Common.SqlHelper.ExecuteReader(myCommand, MyDBConnection, Nothing), IDataReader)
+					Using dr As IDataReader = ValteMex.Orion.Common.SqlHelper.ExecuteReader(myCommand, MyDBConnection, Nothing)
 						If dr.Read() Then
 							Dim value As Object = dr.GetValue(dr.GetOrdinal("SiteAddress"))
 							
