@@ -444,13 +444,11 @@ Public Class MacroParser
 		
 		If messageWithMacros.Contains("${SQL:") Then PrepareMacroStringForSQL(messageWithMacros)
 		
-		Dim parsedMessage As String = mMacroRegExPattern.Replace(messageWithMacros, mMatchHTMLEvaluator)
-		Return parsedMessage
+		Return mMacroRegExPattern.Replace(messageWithMacros, mMatchHTMLEvaluator)
 	End Function
 	
 	Public Function EncodeMacro(messageWithMacros As String) As String
-		Dim parsedMessage As String = mMacroHTMLRegExPattern.Replace(messageWithMacros, mMatchEncodeEvaluator)
-		Return parsedMessage
+		Return mMacroHTMLRegExPattern.Replace(messageWithMacros, mMatchEncodeEvaluator)
 	End Function
 	
 	Public Function GetNetObjectStatus() As String
@@ -1244,9 +1242,7 @@ Public Class MacroParser
 			Return String.Format("${{{0}}}", MacrosValue)
 		End If
 		
-		Dim macroValue As String = mDefaultEmailSettings(MacrosValue)
-		
-		Return macroValue
+		Return mDefaultEmailSettings(MacrosValue)
 	End Function
 	
 	Private Sub TryInitDefaultEmailSettings()

@@ -371,7 +371,6 @@ Friend Module MAC_Functions
     Friend Function MACBin2String(ByVal MACAddress As String) As String
 
         Dim builder As New Text.StringBuilder("000000000000", 24)
-        Dim returnVal As String
         Dim i As Int32
 
         For i = 1 To MACAddress.Length
@@ -382,9 +381,7 @@ Friend Module MAC_Functions
 
         ' Fewer than six characters are left-padded with zeros. More than six keep only the
         ' last six.
-        returnVal = Right(builder.ToString(), 12)
-
-        Return returnVal
+        Return Right(builder.ToString(), 12)
 
     End Function
 
