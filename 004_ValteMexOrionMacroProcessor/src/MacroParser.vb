@@ -602,9 +602,9 @@ Public Class MacroParser
 					' note this need to come after the active object type is set
 					tableName = mActiveObjectType.Table
 					
-					Dim anylist As StringBuilder = New StringBuilder("Where (", 100)
+					Dim whereClause As StringBuilder = New StringBuilder("Where (", 100)
 					
-					With anylist
+					With whereClause
 						'fb289139
 						.Append(mActiveObjectType.Table & "." & mActiveObjectType.IDField)
 						.Append(" = @activeObject)")
@@ -614,7 +614,7 @@ Public Class MacroParser
 						p(p.Length - 1) = New SqlParameter("@activeObject", ActiveObject)
 					End With
 					
-					restrictText = anylist.ToString()
+					restrictText = whereClause.ToString()
 				End If
 				
 				macroValues(0) = macroValues(0).Replace(":"c, "."c)
@@ -981,7 +981,7 @@ Public Class MacroParser
 	
 	Private Function GetParentCriteria(ParentNetObject As String, ActiveObject As String, ActiveObjectType As NetObjectType, ByRef [params] As SqlParameter(), ByRef parentID As String) As String
 		Dim datasetWithParentId As NetObjectDataSet
-		Dim StatusQuery As String
+		Dim parentIdQuery As String
 		Dim parentCriteria As String = String.Empty
 		
 		' Establishes the criteria to be used in querying the database.
@@ -997,9 +997,9 @@ Public Class MacroParser
 			Return String.Empty
 		End If
 		
-		StatusQuery = "Select " & parentObjectType.IDField & " AS ParentID From " + ActiveObjectType.Table + " Where (" & ActiveObjectType.IDField & " = @activeObject)"
+		parentIdQuery = "Select " & parentObjectType.IDField & " AS ParentID From " + ActiveObjectType.Table + " Where (" & ActiveObjectType.IDField & " = @activeObject)"
 		
-		datasetWithParentId = mNetObjectDataSets(StatusQuery, mMyDBConnection, New SqlParameter(0) {New SqlParameter("@activeObject", ActiveObject)})
+		datasetWithParentId = mNetObjectDataSets(parentIdQuery, mMyDBConnection, New SqlParameter(0) {New SqlParameter("@activeObject", ActiveObject)})
 		
 		If Not datasetWithParentId Is Nothing Then
 			' dim the criteria based on the net object id of the parent
@@ -1234,15 +1234,15 @@ Public Class MacroParser
 		Return resultObj
 	End Function
 	
-	Private Function GetDefaultEmailMacro(MacrosValue As String) As String
+	Private Function GetDefaultEmailMacro(Macro As String) As String
 		TryInitDefaultEmailSettings()
 		
-		If Not mDefaultEmailSettings.ContainsKey(MacrosValue) Then
-			mLastError += vbCrLf + "Exception parsing macro ${" + MacrosValue + "}. Default value is missing."
-			Return String.Format("${{{0}}}", MacrosValue)
+		If Not mDefaultEmailSettings.ContainsKey(Macro) Then
+			mLastError += vbCrLf + "Exception parsing macro ${" + Macro + "}. Default value is missing."
+			Return String.Format("${{{0}}}", Macro)
 		End If
 		
-		Return mDefaultEmailSettings(MacrosValue)
+		Return mDefaultEmailSettings(Macro)
 	End Function
 	
 	Private Sub TryInitDefaultEmailSettings()
