@@ -75,15 +75,15 @@ Friend NotInheritable Class DataDictionary
     Friend Function LookupField(ByVal Key As String) As DataDictionaryField
 
         'Need to lookup the Key in the Hashtable
-        Dim tmp As Hashtable = CType(mDataDictionaryFieldsCache(mDictionaryFolder), Hashtable)
+        Dim fieldTable As Hashtable = CType(mDataDictionaryFieldsCache(mDictionaryFolder), Hashtable)
         ' Stored keys are "TABLE.NAME" in upper case, and the table compares without case, so any
         ' casing matches.
-        If tmp.ContainsKey(Key) Then Return CType(tmp(Key), DataDictionaryField)
+        If fieldTable.ContainsKey(Key) Then Return CType(fieldTable(Key), DataDictionaryField)
 
         ' Fallback drops everything up to the first dot, so "A.B.C" is retried as "B.C".
         If Key.Contains(".") Then
             Key = Key.Substring(Key.IndexOf("."c) + 1)
-            If tmp.ContainsKey(Key) Then Return CType(tmp(Key), DataDictionaryField)
+            If fieldTable.ContainsKey(Key) Then Return CType(fieldTable(Key), DataDictionaryField)
         End If
 
         Return Nothing
@@ -92,16 +92,16 @@ Friend NotInheritable Class DataDictionary
 
     Friend ReadOnly Property Count() As Integer
         Get
-            Dim tmp As Hashtable = CType(mDataDictionaryFieldsCache(mDictionaryFolder), Hashtable)
-            Return tmp.Count
+            Dim fieldTable As Hashtable = CType(mDataDictionaryFieldsCache(mDictionaryFolder), Hashtable)
+            Return fieldTable.Count
         End Get
     End Property
 
     Friend Sub Clear()
-        Dim tmp As Hashtable = CType(mDataDictionaryFieldsCache(mDictionaryFolder), Hashtable)
+        Dim fieldTable As Hashtable = CType(mDataDictionaryFieldsCache(mDictionaryFolder), Hashtable)
         ' Empties the shared table for this folder, which affects every instance that points at
         ' it. Its last refresh is forgotten too, so the next Refresh reads the files again.
-        tmp.Clear()
+        fieldTable.Clear()
         mLastUpdates.Remove(mDictionaryFolder)
         mDictionaryState = DataDictionaryStates.None
     End Sub
@@ -149,7 +149,7 @@ Friend NotInheritable Class DataDictionary
 
     Friend Function LoadDictionary(ByVal Filename As String) As Boolean
 
-        Dim tmp As Hashtable = CType(mDataDictionaryFieldsCache(mDictionaryFolder), Hashtable)
+        Dim fieldTable As Hashtable = CType(mDataDictionaryFieldsCache(mDictionaryFolder), Hashtable)
         Try
 
             'We want to replace all tokens in the XML file before we proceed
@@ -171,7 +171,7 @@ Friend NotInheritable Class DataDictionary
                     tmpField = New DataDictionaryField()
                     If tmpField.Load(node) Then
                         ' A field already known is replaced, so a reload picks up an edited file.
-                        tmp(tmpField.Key) = tmpField
+                        fieldTable(tmpField.Key) = tmpField
                     End If
                 Next
                 mDictionaryState = mDictionaryState Or DataDictionaryStates.DictionaryLoaded
