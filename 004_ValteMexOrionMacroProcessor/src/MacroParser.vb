@@ -444,13 +444,11 @@ Public Class MacroParser
 		
 		If messageWithMacros.Contains("${SQL:") Then PrepareMacroStringForSQL(messageWithMacros)
 		
-		Dim parsedMessage As String = mMacroRegExPattern.Replace(messageWithMacros, mMatchHTMLEvaluator)
-		Return parsedMessage
+		Return mMacroRegExPattern.Replace(messageWithMacros, mMatchHTMLEvaluator)
 	End Function
 	
 	Public Function EncodeMacro(messageWithMacros As String) As String
-		Dim parsedMessage As String = mMacroHTMLRegExPattern.Replace(messageWithMacros, mMatchEncodeEvaluator)
-		Return parsedMessage
+		Return mMacroHTMLRegExPattern.Replace(messageWithMacros, mMatchEncodeEvaluator)
 	End Function
 	
 	Public Function GetNetObjectStatus() As String
@@ -604,9 +602,9 @@ Public Class MacroParser
 					' note this need to come after the active object type is set
 					tableName = mActiveObjectType.Table
 					
-					Dim anylist As StringBuilder = New StringBuilder("Where (", 100)
+					Dim whereClause As StringBuilder = New StringBuilder("Where (", 100)
 					
-					With anylist
+					With whereClause
 						'fb289139
 						.Append(mActiveObjectType.Table & "." & mActiveObjectType.IDField)
 						.Append(" = @activeObject)")
@@ -616,7 +614,7 @@ Public Class MacroParser
 						p(p.Length - 1) = New SqlParameter("@activeObject", ActiveObject)
 					End With
 					
-					restrictText = anylist.ToString()
+					restrictText = whereClause.ToString()
 				End If
 				
 				macroValues(0) = macroValues(0).Replace(":"c, "."c)
@@ -820,13 +818,11 @@ Public Class MacroParser
 						If value Is Nothing Then value = netObjectDataSetForCustomTable.GetFieldValue(ExpressAlias(rhs))
 						
 						If Not value Is Nothing Then
-							Dim formattedValue As Object = CType(value, Object)
-							
 							If CalledBySQLMacro Then
-								If IsDBNull(formattedValue) Then
+								If IsDBNull(value) Then
 									Return String.Empty
 								Else
-									Return formattedValue.ToString()
+									Return value.ToString()
 								End If
 							Else
 								If String.IsNullOrEmpty(Alias_CMD) Then
@@ -859,7 +855,7 @@ Public Class MacroParser
 				"Else 'https://' + ServerName + ':' + CAST(Port AS nvarchar) End AS SiteAddress " & _
 				"FROM Websites WHERE Type = 'primary'"
 			
-			Dim ds As NetObjectDataSet = mNetObjectDataSets(SQL.ToString(), MyDBConnection, Nothing)
+			Dim ds As NetObjectDataSet = mNetObjectDataSets(SQL, MyDBConnection, Nothing)
 			
 			If String.IsNullOrEmpty(ObjectType) Or String.IsNullOrEmpty(ObjectId) Then
 				' Historical reason for the weird logic
@@ -924,7 +920,7 @@ Public Class MacroParser
 		Dim result As String = ""
 		Using myCommand As SqlCommand = SqlHelper.GetTextCommand(query)
 			If Not [params] Is Nothing Then myCommand.Parameters.AddRange([params])
-			Using dr As IDataReader = DirectCast(ValteMex.Orion.Common.SqlHelper.ExecuteReader(myCommand, MyDBConnection, Nothing), IDataReader)
+			Using dr As IDataReader = ValteMex.Orion.Common.SqlHelper.ExecuteReader(myCommand, MyDBConnection, Nothing)
 				If dr.Read() Then
 					result = Convert.ToString(dr.GetValue(dr.GetOrdinal(propertyName)))
 				End If
@@ -941,7 +937,7 @@ Public Class MacroParser
 		If Not MyDBConnection Is Nothing Then
 			Using myCommand As SqlCommand = SqlHelper.GetTextCommand(SQL)
 				Try
-					Using dr As IDataReader = DirectCast(ValteMex.Orion.Common.SqlHelper.ExecuteReader(myCommand, MyDBConnection, Nothing), IDataReader)
+					Using dr As IDataReader = ValteMex.Orion.Common.SqlHelper.ExecuteReader(myCommand, MyDBConnection, Nothing)
 						If dr.Read() Then
 							Dim value As Object = dr.GetValue(dr.GetOrdinal("SiteAddress"))
 							
@@ -985,7 +981,7 @@ Public Class MacroParser
 	
 	Private Function GetParentCriteria(ParentNetObject As String, ActiveObject As String, ActiveObjectType As NetObjectType, ByRef [params] As SqlParameter(), ByRef parentID As String) As String
 		Dim datasetWithParentId As NetObjectDataSet
-		Dim StatusQuery As String
+		Dim parentIdQuery As String
 		Dim parentCriteria As String = String.Empty
 		
 		' Establishes the criteria to be used in querying the database.
@@ -1001,9 +997,9 @@ Public Class MacroParser
 			Return String.Empty
 		End If
 		
-		StatusQuery = "Select " & parentObjectType.IDField & " AS ParentID From " + ActiveObjectType.Table + " Where (" & ActiveObjectType.IDField & " = @activeObject)"
+		parentIdQuery = "Select " & parentObjectType.IDField & " AS ParentID From " + ActiveObjectType.Table + " Where (" & ActiveObjectType.IDField & " = @activeObject)"
 		
-		datasetWithParentId = mNetObjectDataSets(StatusQuery, mMyDBConnection, New SqlParameter(0) {New SqlParameter("@activeObject", ActiveObject)})
+		datasetWithParentId = mNetObjectDataSets(parentIdQuery, mMyDBConnection, New SqlParameter(0) {New SqlParameter("@activeObject", ActiveObject)})
 		
 		If Not datasetWithParentId Is Nothing Then
 			' dim the criteria based on the net object id of the parent
@@ -1238,17 +1234,15 @@ Public Class MacroParser
 		Return resultObj
 	End Function
 	
-	Private Function GetDefaultEmailMacro(MacrosValue As String) As String
+	Private Function GetDefaultEmailMacro(Macro As String) As String
 		TryInitDefaultEmailSettings()
 		
-		If Not mDefaultEmailSettings.ContainsKey(MacrosValue) Then
-			mLastError += vbCrLf + "Exception parsing macro ${" + MacrosValue + "}. Default value is missing."
-			Return String.Format("${{{0}}}", MacrosValue)
+		If Not mDefaultEmailSettings.ContainsKey(Macro) Then
+			mLastError += vbCrLf + "Exception parsing macro ${" + Macro + "}. Default value is missing."
+			Return String.Format("${{{0}}}", Macro)
 		End If
 		
-		Dim macroValue As String = mDefaultEmailSettings(MacrosValue)
-		
-		Return macroValue
+		Return mDefaultEmailSettings(Macro)
 	End Function
 	
 	Private Sub TryInitDefaultEmailSettings()
