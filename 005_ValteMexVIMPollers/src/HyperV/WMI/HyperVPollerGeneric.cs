@@ -52,22 +52,22 @@ namespace ValteMex.VIM.Pollers.HyperV.WMI
 				hyperVHost.PollingMethod = HostPollingMethod.WMI;
 				var wmiRequest = CreateWmiRequest(null);
 
-				using (WmiConnection host = Manager.OpenConnection(wmiRequest))
+				using (WmiConnection cimv2Connection = Manager.OpenConnection(wmiRequest))
 				{
 					// Basic computer system information
-					FillHostComputerSystemInfo(host, hyperVHost);
+					FillHostComputerSystemInfo(cimv2Connection, hyperVHost);
 
 					// Basic operating system information
-					FillHostOperatingSystemInfo(host, hyperVHost);
+					FillHostOperatingSystemInfo(cimv2Connection, hyperVHost);
 
 					// Basic processor information
-					FillHostProcessorInfo(host, hyperVHost);
+					FillHostProcessorInfo(cimv2Connection, hyperVHost);
 
 					// Processor statistics
-					FillHostProcessorStatistics(host, hyperVHost);
+					FillHostProcessorStatistics(cimv2Connection, hyperVHost);
 
 					// Network statistics
-					FillHostNetworkStatistics(host, hyperVHost);
+					FillHostNetworkStatistics(cimv2Connection, hyperVHost);
 
 					// Host information The VM info. (From Msvm_ComputerSystem MEO's)
 					FillHostAndVirtualMachinesInfo(retVal);
@@ -79,7 +79,7 @@ namespace ValteMex.VIM.Pollers.HyperV.WMI
 					}
 
 					// Virtual computer systems
-					FillVirtualMachinesStatistics(host, retVal.VirtualMachines);
+					FillVirtualMachinesStatistics(cimv2Connection, retVal.VirtualMachines);
 
 				} // connection to root\cimv2 opened here closed
 
