@@ -196,11 +196,11 @@ namespace ValteMex.VIM.Pollers.HyperV.WMI
 			var escapedSystemDirectory = systemDirectory.Replace("\\", "\\\\").Replace("'", "\\'");
 			WmiQueryBuilder.AddCondition(newQuery, String.Format("name = '{0}\\\\{1}'", escapedSystemDirectory, fileName), WmiQueryBuilder.WQLConditionType.Equal);
 			var request = CreateWmiRequest(newQuery);
-			using (IDataReader resultCollection2 = Manager.Query(request, cimv2Connection))
+			using (IDataReader dataFileResult = Manager.Query(request, cimv2Connection))
 			{
-				while (resultCollection2.Read())
+				while (dataFileResult.Read())
 				{
-					hostResult.VMwareProductVersion = WmiReaderHelper.ReadValue<string>(resultCollection2, CIMDataFile.Version.ToString());
+					hostResult.VMwareProductVersion = WmiReaderHelper.ReadValue<string>(dataFileResult, CIMDataFile.Version.ToString());
 					break;
 				}
 			}
@@ -215,7 +215,7 @@ namespace ValteMex.VIM.Pollers.HyperV.WMI
 			var wmiRequest = CreateWmiRequest(query);
 			using (var result = Manager.Query(wmiRequest, cimv2Connection))
 			{
-				string sumProcessorName = String.Empty;
+				string processorName = String.Empty;
 				uint sumProcessorCurrentClockSpeed = 0;
 				uint cpuCoreCount = 0;
 				int processorCount = 0;
@@ -223,12 +223,12 @@ namespace ValteMex.VIM.Pollers.HyperV.WMI
 				{
 					// Only the last processor's name is kept. Packages are assumed to share one
 					// model.
-					sumProcessorName = WmiReaderHelper.ReadValue<string>(result, Win32Processor.Name.ToString());
+					processorName = WmiReaderHelper.ReadValue<string>(result, Win32Processor.Name.ToString());
 					sumProcessorCurrentClockSpeed += WmiReaderHelper.ReadValue<uint>(result, Win32Processor.CurrentClockSpeed.ToString());
 					cpuCoreCount += WmiReaderHelper.ReadValue<uint>(result, Win32Processor.NumberOfCores.ToString());
 					processorCount++;
 				}
-				hostResult.ProcessorType = sumProcessorName;
+				hostResult.ProcessorType = processorName;
 				// The summed clock is cast to int before the division and averaged over packages.
 				// For example, 2 × 2600 MHz gives 2600. Zero packages yields 0 rather than
 				// dividing by zero.
@@ -448,7 +448,7 @@ namespace ValteMex.VIM.Pollers.HyperV.WMI
 									continue;
 								}
 
-								var hostState = WmiReaderHelper.ReadValue<ushort>(result, MsvmComputerSystem.HealthState.ToString());
+								var healthState = WmiReaderHelper.ReadValue<ushort>(result, MsvmComputerSystem.HealthState.ToString());
 								var operationalStatus = (ushort[])result[MsvmComputerSystem.OperationalStatus.ToString()];
 
 								// host VM
@@ -458,7 +458,7 @@ namespace ValteMex.VIM.Pollers.HyperV.WMI
 									{
 										hostAttributesLoaded = true;
 										// host instance
-										hyperVPollerResult.HyperVHost.ManagedStatus = HyperVPollerHelper.DetermineManagedStatus(hostState, operationalStatus[0]);
+										hyperVPollerResult.HyperVHost.ManagedStatus = HyperVPollerHelper.DetermineManagedStatus(healthState, operationalStatus[0]);
 										
 										LogPollDetails(LoggingPhase.OneTime, "Host found");
 									}
@@ -476,7 +476,7 @@ namespace ValteMex.VIM.Pollers.HyperV.WMI
 																	Name = WmiReaderHelper.ReadValue<string>(result, MsvmComputerSystem.ElementName.ToString()),
 																	PowerState = new VirtualMachineState(),
 																	GuestState = new GuestState(),
-																	ManagedStatus = HyperVPollerHelper.DetermineManagedStatus(hostState, operationalStatus[0]),
+																	ManagedStatus = HyperVPollerHelper.DetermineManagedStatus(healthState, operationalStatus[0]),
 																};
 
 								Guid vmUuid;
@@ -905,11 +905,11 @@ namespace ValteMex.VIM.Pollers.HyperV.WMI
 									// Host-wide MHz is cores times the average clock times the
 									// load. For example, 8 cores at 2500 MHz with 25 % load gives
 									// 5000. CPUShares is that value rounded.
-									double cpuHzUsed = ((host.CpuCoreCount ?? 0) *
+									double cpuMhzUsed = ((host.CpuCoreCount ?? 0) *
 																	 host.CpuMhz *
 																	 (processorLoad / 100.0));
-									vmResult.CpuUsageMHz.Avg = vmResult.CpuUsageMHz.Max = vmResult.CpuUsageMHz.Min = cpuHzUsed;
-									vmResult.CPUShares = (int) Math.Round(cpuHzUsed);
+									vmResult.CpuUsageMHz.Avg = vmResult.CpuUsageMHz.Max = vmResult.CpuUsageMHz.Min = cpuMhzUsed;
+									vmResult.CPUShares = (int) Math.Round(cpuMhzUsed);
 								}
 								break;
 								case VirtualSystemSettingData.MemoryUsage:
@@ -957,9 +957,9 @@ namespace ValteMex.VIM.Pollers.HyperV.WMI
 		{
 			LogPollDetails(LoggingPhase.Start, vmStatistics);
 
-			foreach (var vm in vmStatistics)
+			foreach (var adapterStatistics in vmStatistics)
 			{
-				var networkAdapterName = vm[Win32PerfFormattedDataNvspNicStatsHyperVVirtualNetworkAdapter.Name.ToString()] as string;
+				var networkAdapterName = adapterStatistics[Win32PerfFormattedDataNvspNicStatsHyperVVirtualNetworkAdapter.Name.ToString()] as string;
 				if (networkAdapterName != null)
 				{
 					//Hyper-V 2.0 - remove the second part added to VM's network adapter. E.g. _47e28478-8d4d-4b35-a3a8-b573c099bd16--3CC35B5345D9/600 (/600 means 600GB DVD)
@@ -976,21 +976,21 @@ namespace ValteMex.VIM.Pollers.HyperV.WMI
 						{
 							// Network usage
 							// in bytes - we need to get info in KBytes
-							double value = ((UInt64)vm[Win32PerfFormattedDataNvspNicStatsHyperVVirtualNetworkAdapter.BytesPersec.ToString()]) / 1024d;
+							double value = ((UInt64)adapterStatistics[Win32PerfFormattedDataNvspNicStatsHyperVVirtualNetworkAdapter.BytesPersec.ToString()]) / 1024d;
 							currentVm.NetworkUsageRate.Avg = currentVm.NetworkUsageRate.Avg + value;
 							currentVm.NetworkUsageRate.Min = currentVm.NetworkUsageRate.Min + value;
 							currentVm.NetworkUsageRate.Max = currentVm.NetworkUsageRate.Max + value;
 
 							// Network Receive
 							// in bytes - we need to get info in KBytes
-							value = ((UInt64)vm[Win32PerfFormattedDataNvspNicStatsHyperVVirtualNetworkAdapter.BytesReceivedPersec.ToString()]) / 1024d;
+							value = ((UInt64)adapterStatistics[Win32PerfFormattedDataNvspNicStatsHyperVVirtualNetworkAdapter.BytesReceivedPersec.ToString()]) / 1024d;
 							currentVm.NetworkReceiveRate.Avg = currentVm.NetworkReceiveRate.Avg + value;
 							currentVm.NetworkReceiveRate.Min = currentVm.NetworkReceiveRate.Min + value;
 							currentVm.NetworkReceiveRate.Max = currentVm.NetworkReceiveRate.Max + value;
 
 							// Network Transmit
 							// in bytes - we need to get info in KBytes
-							value = ((UInt64)vm[Win32PerfFormattedDataNvspNicStatsHyperVVirtualNetworkAdapter.BytesSentPersec.ToString()]) / 1024d;
+							value = ((UInt64)adapterStatistics[Win32PerfFormattedDataNvspNicStatsHyperVVirtualNetworkAdapter.BytesSentPersec.ToString()]) / 1024d;
 							currentVm.NetworkTransmitRate.Avg = currentVm.NetworkTransmitRate.Avg + value;
 							currentVm.NetworkTransmitRate.Min = currentVm.NetworkTransmitRate.Min + value;
 							currentVm.NetworkTransmitRate.Max = currentVm.NetworkTransmitRate.Max + value;
