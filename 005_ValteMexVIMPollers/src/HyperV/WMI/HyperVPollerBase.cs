@@ -95,9 +95,7 @@ namespace ValteMex.VIM.Pollers.HyperV.WMI
                 while (dataReader.Read())
                 {
 
-                    TResult value = WmiReaderHelper.ReadValue<TResult>(dataReader, propertyName);
-
-                    return value;
+                    return WmiReaderHelper.ReadValue<TResult>(dataReader, propertyName);
                 }
                 return default(TResult);
             }

@@ -275,8 +275,7 @@ namespace ValteMex.VIM.Pollers.HyperV.WMI
 
 			try
 			{
-				var virtualMachinesIpsList = GetVirtualMachinesIpAddresses();
-				inventoryResult.IpAdresses = FilterVmIpAddress(virtualMachinesIpsList, IgnoredIpAddrRegex);
+				inventoryResult.IpAdresses = FilterVmIpAddress(GetVirtualMachinesIpAddresses(), IgnoredIpAddrRegex);
 				inventoryResult.IsSupported = true;
 				inventoryResult.Outcome = ResultState.Success;
 			}
