@@ -61,21 +61,21 @@ namespace ValteMex.VIM.DiscoveryPlugin.Activities
             }
 
             var vmService = endpoint.GetFirstProtocolOfType<VMwareVSphereService>();
-            var isVmServiceFoundInEndpoint = false;
-            // Despite their names, the isVmServiceFoundInEndpoint and isVimDeviceFoundInEndpoint
-            // flags are true when the item was absent and had to be created.
+            var isVmServiceMissingInEndpoint = false;
+            // The isVmServiceMissingInEndpoint and isVimDeviceMissingInEndpoint flags are true
+            // when the item was absent and had to be created.
             if (vmService == null)
             {
                 vmService = new VMwareVSphereService();
-                isVmServiceFoundInEndpoint = true;
+                isVmServiceMissingInEndpoint = true;
             }
 
             var vimDevice = endpoint.GetFirstFeatureOfType<VMwareVSphereDevice>();
-            var isVimDeviceFoundInEndpoint = false;
+            var isVimDeviceMissingInEndpoint = false;
             if (vimDevice == null)
             {
                 vimDevice = new VMwareVSphereDevice();
-                isVimDeviceFoundInEndpoint = true;
+                isVimDeviceMissingInEndpoint = true;
             }
 
             var doProbeParams = new DoProbeParams { Cfg = cfg, Endpoint = endpoint,
@@ -85,13 +85,13 @@ namespace ValteMex.VIM.DiscoveryPlugin.Activities
             // Newly created objects are attached only after a successful connection, so a failed
             // probe adds nothing to the endpoint. Objects that already existed are updated in
             // place either way.
-            if (isVmServiceFoundInEndpoint && vmService.SuccessfullyConnected)
+            if (isVmServiceMissingInEndpoint && vmService.SuccessfullyConnected)
             {
                 log.Debug("Protocol of type VMwareVSphereService not found - it was added.");
                 endpoint.Protocols.Add(vmService);
             }
 
-            if (isVimDeviceFoundInEndpoint && vmService.SuccessfullyConnected)
+            if (isVimDeviceMissingInEndpoint && vmService.SuccessfullyConnected)
             {
                 log.Debug("Feature of type VMwareVSphereDevice not found - it was added.");
                 endpoint.Features.Add(vimDevice);
