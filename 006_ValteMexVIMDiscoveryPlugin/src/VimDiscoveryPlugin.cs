@@ -451,8 +451,8 @@ namespace ValteMex.VIM.DiscoveryPlugin
                 }
                 // This runs even when IsVMWareEsx is null. ProductName is passed as stored and may
                 // be null or empty.
-                var productName = VimHelper.GetVmwareEntityType(foundVim.ProductName);
-                if (string.Compare(productName, "Orion.VIM.Hosts", StringComparison.OrdinalIgnoreCase) == 0)
+                var entityType = VimHelper.GetVmwareEntityType(foundVim.ProductName);
+                if (string.Compare(entityType, "Orion.VIM.Hosts", StringComparison.OrdinalIgnoreCase) == 0)
                 {
                     // The ??= pattern builds the predicate only once per node, on first use. The
                     // predicate captures actualNode and removes only pollers whose NetObjectType
