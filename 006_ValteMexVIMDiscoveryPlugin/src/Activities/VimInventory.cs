@@ -171,15 +171,13 @@ namespace ValteMex.VIM.DiscoveryPlugin.Activities
                         {
                             string parentVCenterIP = endpoint.IPAddress.ToString();
                             // Each host records the vCenter address as its parent.
-                            IEnumerable<DiscoveredEndpoint> enumerable = GenerateEsxHosts(esxHosts, hopCount, parentVCenterIP);
-                            newEndpoints.AddRange(enumerable);
+                            newEndpoints.AddRange(GenerateEsxHosts(esxHosts, hopCount, parentVCenterIP));
                         }
 
                         List<VMwVirtualMachine> machines = esxBundle.Item2;
                         if (machines != null && machines.Count > 0)
                         {
-                            IEnumerable<DiscoveredEndpoint> enumerable = GenerateVirtualMachines(machines, endpoint.HopLeftCount);
-                            newEndpoints.AddRange(enumerable);
+                            newEndpoints.AddRange(GenerateVirtualMachines(machines, endpoint.HopLeftCount));
                         }
 
                         endpoint.AddActivityResult(new ActivityResultBase()
@@ -201,9 +199,7 @@ namespace ValteMex.VIM.DiscoveryPlugin.Activities
         }
         private static List<IPAddress> ValidateAddresses(IEnumerable<string> addresses)
         {
-            List<IPAddress> newAddresess = addresses.Select(ParseAddress).Where(item => item != null).ToList<IPAddress>();
-
-            return newAddresess;
+            return addresses.Select(ParseAddress).Where(item => item != null).ToList<IPAddress>();
         }
 
         /// <summary>
@@ -261,9 +257,7 @@ namespace ValteMex.VIM.DiscoveryPlugin.Activities
             // several endpoints, and duplicates are left to deduplication.
             var addresses = machines.SelectMany(VMwareEntityReader.GetAddressesForGuest).Select(ParseAddress).Where(item => item != null);
 
-            var newEndpoints = addresses.Select(item => CreateEndpointFromIpAddress(item, hopCount));
-
-            return newEndpoints;
+            return addresses.Select(item => CreateEndpointFromIpAddress(item, hopCount));
         }
 
         /// <summary>
