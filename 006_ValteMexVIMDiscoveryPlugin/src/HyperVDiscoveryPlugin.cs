@@ -40,8 +40,7 @@ namespace ValteMex.VIM.DiscoveryPlugin
         public DiscoveryPluginJobDescriptionBase GetJobDescription(DiscoveryConfigurationBase discoveryConfiguration)
         {
             // The job description carries no settings taken from the configuration.
-            var jobDesc = new HyperVDiscoveryPluginJobDescription();
-            return jobDesc;
+            return new HyperVDiscoveryPluginJobDescription();
         }
 
         public IList<Activity> GetDetectionDefinitions()
@@ -57,9 +56,7 @@ namespace ValteMex.VIM.DiscoveryPlugin
         public IList<PostProcessingTask> GetPostProcessingTaskDefinition()
         {
             // This plugin defines no post-processing tasks.
-            List<PostProcessingTask> postProcessingTasks = new List<PostProcessingTask>();
-
-            return postProcessingTasks;
+            return new List<PostProcessingTask>();
         }
 
         public DiscoveryPluginResultBase LoadResults(int profileID)
@@ -320,8 +317,7 @@ namespace ValteMex.VIM.DiscoveryPlugin
         {
             // The node, address and credentials are not used; a default configuration is returned
             // for every one-time job.
-            var jobConfig = new HyperVDiscoveryPluginConfiguration();
-            return jobConfig;
+            return new HyperVDiscoveryPluginConfiguration();
         }
 
         public void GetDiscoveredResourcesManagedStatus(DiscoveredObjectTree treeOfSelection, int nodeId)

@@ -178,8 +178,7 @@ namespace ValteMex.VIM.DiscoveryPlugin
 
         public IList<PostProcessingTask> GetPostProcessingTaskDefinition()
         {
-            var list = new List<PostProcessingTask>();
-            return list;
+            return new List<PostProcessingTask>();
         }
 
         /// <summary>
@@ -395,9 +394,7 @@ namespace ValteMex.VIM.DiscoveryPlugin
             var credentialIDs = migrationDal.GetCredentials(profileID);
             config.SelectedVmWareCredentials.AddRange(credentialIDs);
 
-            var value = DiscoveryPluginConfigurationSerializer.Serialize(this, config);
-
-            return value;
+            return DiscoveryPluginConfigurationSerializer.Serialize(this, config);
         }
 
         /// <summary>
@@ -515,9 +512,7 @@ namespace ValteMex.VIM.DiscoveryPlugin
         /// </summary>
         public DiscoveryPluginConfigurationBase GetOneTimeJobConfiguration(int? nodeId, System.Net.IPAddress ip, List<Orion.Core.SharedCredentials.Credential> credentials)
         {
-            var vimConfig = new VimDiscoveryPluginConfiguration() { SelectedVmWareCredentials = new List<long>() };
-
-            return vimConfig;
+            return new VimDiscoveryPluginConfiguration() { SelectedVmWareCredentials = new List<long>() };
         }
 
         public IEnumerable<ISelectionType> GetSelectionTypes()
