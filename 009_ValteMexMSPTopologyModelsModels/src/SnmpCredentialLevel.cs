@@ -6,7 +6,7 @@ namespace ValteMex.MSP.Topology.Models.Models
 	/// Data contract values serialize as the EnumMember strings, so renaming members keeps the wire
 	/// format.
 	/// </summary>
-	[DataContract(Namespace = "http://schemas.example/2018/msp/network/discovery")]
+	[DataContract(Namespace = Constants.SerializationNamespace)]
 	public enum SnmpCredentialLevel
 	{
 		[EnumMember(Value = "noAuthNoPriv")] NoAuthNoPrivacy = 0,
