@@ -36,12 +36,10 @@ namespace ValteMex.NPM.Jobs {
     #region Static Methods
 
     public static JobDescription CreateJobDescription(DiscoveryJobDescription settings) {
-      var jobDescription = new JobDescription {
+      return new JobDescription {
         TypeName = typeof (DiscoveryJob).AssemblyQualifiedName,
         JobDetailConfiguration = SerializationHelper<DiscoveryJobDescription>.ToXmlString(settings)
       };
-
-      return jobDescription;
     }
 
     #endregion
@@ -59,7 +57,7 @@ namespace ValteMex.NPM.Jobs {
 
       // Any version other than SNMP3 falls back to community-string credentials.
       if (_jobDescription.SNMPVersion == SNMPVersion.SNMP3) {
-        var credentialsV3 = new SnmpCredentialsV3 {
+        _credentials = new SnmpCredentialsV3 {
           UserName = jdesCredentials.SNMPv3UserName,
           PrivacyType = jdesCredentials.SNMPv3PrivacyType,
           AuthenticationType = jdesCredentials.SNMPv3AuthType.GetNetType(),
@@ -68,8 +66,6 @@ namespace ValteMex.NPM.Jobs {
           AuthenticationPassword = jdesCredentials.SNMPv3AuthPassword,
           AuthenticationKeyIsPassword = jdesCredentials.SNMPV3AuthKeyIsPwd,
         };
-        
-        _credentials = credentialsV3;
       } else {
         _credentials = new ValteMex.Orion.Core.Models.Credentials.SnmpCredentialsV2 { Community = jdesCredentials.CommunityString };
       }
@@ -81,7 +77,6 @@ namespace ValteMex.NPM.Jobs {
       ConfigureServices(host);
       ConfigureDiscovery();
 
-      INpmDiscovery discovery = _discovery;
       NpmDiscoveryConfiguration discoveryConfiguration = new NpmDiscoveryConfiguration {
         IPAddress = _jobDescription.IPAddress,
         SNMPCredentials = _credentials,
@@ -93,7 +88,7 @@ namespace ValteMex.NPM.Jobs {
       };
       // ToArray runs the discovery fully before the output stream is opened, so a failing
       // discovery writes no result stream.
-      var discoveredDiscoveryResults = discovery.DoDiscovery(discoveryConfiguration).ToArray();
+      var discoveredDiscoveryResults = _discovery.DoDiscovery(discoveryConfiguration).ToArray();
       // The serializer type must match the array element type the host reads back.
       DataContractSerializer ser = new DataContractSerializer(typeof (DiscoveredInterface[]));
       
@@ -110,9 +105,8 @@ namespace ValteMex.NPM.Jobs {
       Assembly assembly = Assembly.LoadFrom(_jobDescription.NPMPluginAssemblyName);
       // Passing true makes an unknown type name throw instead of returning null.
       Type type = assembly.GetType(_jobDescription.NPMPluginTypeName, true);
-      object obj = Activator.CreateInstance(type);
       // The cast throws if the plug-in type does not implement INpmDiscovery.
-      _discovery = (INpmDiscovery)obj;
+      _discovery = (INpmDiscovery)Activator.CreateInstance(type);
 
       ParseCredentials();
     }

@@ -24,12 +24,11 @@ namespace ValteMex.NPM.Jobs
     public static JobDescription CreateJobDescription(
       UcsJobDescription settings)
     {
-      var jd = new JobDescription {
+      return new JobDescription {
                                   TypeName = typeof (UcsJob).AssemblyQualifiedName,
                                   JobDetailConfiguration =
                                     Serializer.ToXmlString(settings)
                                       };
-      return jd;
     }
     #endregion
 
