@@ -36,9 +36,8 @@ namespace ValteMex.NPM.UCS
         {
             IEnumerable<XElement> dnElts = from name in _names select new XElement("classId", new XAttribute("value", name));
 
-            XElement filter = new XElement("configResolveClasses",
+            return new XElement("configResolveClasses",
                 new XAttribute("inHierarchical", Hierarchical), new XElement("inIds", dnElts));
-            return filter;
         }
     }
 }

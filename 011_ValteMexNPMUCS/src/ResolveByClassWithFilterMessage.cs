@@ -32,13 +32,11 @@ namespace ValteMex.NPM.UCS
 
             // The class appears in both the filter and the request, and inHierarchical is always
             // "false".
-            XElement message = new XElement("configResolveClass",
+            return new XElement("configResolveClass",
                 new XAttribute("inHierarchical", "false"),
                 new XAttribute("classId", _classId),
                 filter
             );
-
-            return message;
         }
     }
 }

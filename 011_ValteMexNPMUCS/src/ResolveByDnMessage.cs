@@ -36,9 +36,8 @@ namespace ValteMex.NPM.UCS
         {
             IEnumerable<XElement> dnElts = from name in _names select new XElement("dn", new XAttribute("value", name));
 
-            XElement filter = new XElement("configResolveDns",
+            return new XElement("configResolveDns",
                 new XAttribute("inHierarchical", Hierarchical), new XElement("inDns", dnElts));
-            return filter;
         }
     }
 }

@@ -38,13 +38,11 @@ namespace ValteMex.NPM.UCS
             );
 
             // Hierarchical is ignored here: inHierarchical is always sent as "false".
-            XElement message = new XElement("configResolveDn",
+            return new XElement("configResolveDn",
                 new XAttribute("inHierarchical", "false"),
                 new XAttribute("dn", _dn),
                 filter
             );
-
-            return message;
         }
     }
 }

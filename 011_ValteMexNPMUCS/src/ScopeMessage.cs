@@ -31,8 +31,7 @@ namespace ValteMex.NPM.UCS
         /// </summary>
         private IEnumerable<object> GetAttributes()
         {
-            var Intervalhierarchical = new XAttribute("inHierarchical", Hierarchical);
-            yield return Intervalhierarchical;
+            yield return new XAttribute("inHierarchical", Hierarchical);
 
             if(!String.IsNullOrEmpty(_distringuishedName)){
                 yield return new XAttribute("dn",_distringuishedName);
@@ -45,8 +44,7 @@ namespace ValteMex.NPM.UCS
 
         protected override XElement GetMessage()
         {
-            var type = new XElement("configScope", GetAttributes().ToArray());
-            return type;
+            return new XElement("configScope", GetAttributes().ToArray());
         }
     }
 }

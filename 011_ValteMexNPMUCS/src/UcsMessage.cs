@@ -16,8 +16,7 @@ namespace ValteMex.NPM.UCS
 
         public IEnumerable<ManagedObject> Send(IUcsConnection connection)
         {
-            var elt = GetMessage();
-            return Send(connection, elt);
+            return Send(connection, GetMessage());
         }
 
         /// <summary>

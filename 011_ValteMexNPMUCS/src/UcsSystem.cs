@@ -30,8 +30,7 @@ namespace ValteMex.NPM.UCS
         public IEnumerable<ManagedObject> QueryByClass(string classId)
         {
             var message = new ResolveByClassMessage(classId);
-            var objects = message.Send(_connection);
-            return objects;
+            return message.Send(_connection);
         }
 
         /// <summary>
@@ -42,53 +41,43 @@ namespace ValteMex.NPM.UCS
         {
             var message = new ResolveByClassWithFilterMessage(UCSClasses.eventRecord, UCSFilterTypes.ge,
                                                               UcsAttributes.EventRecord.created, lastTime.ToString("s"));
-            var objects = message.Send(_connection);
-            return objects;
+            return message.Send(_connection);
         }
 
         public IEnumerable<ManagedObject> GetSwitches()
         {
-            var switches = QueryByClass(UCSClasses.networkElement);
-            return switches;
+            return QueryByClass(UCSClasses.networkElement);
         }
 
         public IEnumerable<ManagedObject> GetChassis()
         {
-            var chassisList = QueryByClass(UCSClasses.equipmentChassis);
-            return chassisList;
+            return QueryByClass(UCSClasses.equipmentChassis);
         }
 
         public IEnumerable<ManagedObject> GetBlades()
         {
-            var blades = QueryByClass(UCSClasses.computeBlade);
-            return blades;
+            return QueryByClass(UCSClasses.computeBlade);
         }
 
         public IEnumerable<ManagedObject> GetAllPsus()
         {
-            var psuClassID = UCSClasses.equipmentPsu;
-            var psus = QueryByClass(psuClassID);
-            return psus;
+            return QueryByClass(UCSClasses.equipmentPsu);
         }
 
         public IEnumerable<ManagedObject> GetAllFans()
         {
-            var fanClassID = UCSClasses.equipmentFan;
-            var fans = QueryByClass(fanClassID);
-            return fans;
+            return QueryByClass(UCSClasses.equipmentFan);
         }
 
         public IEnumerable<ManagedObject> GetMgmtIf()
         {
-            var mgmt = QueryByClass(UCSClasses.EthIf);
-            return mgmt;
+            return QueryByClass(UCSClasses.EthIf);
         }
 
         public ManagedObject GetManager() 
         {
-            var manager = QueryByClass(UCSClasses.topSystem);
             // Throws if the controller returns no topSystem object.
-            return manager.First();
+            return QueryByClass(UCSClasses.topSystem).First();
         }
 
         /// <summary>
@@ -97,26 +86,17 @@ namespace ValteMex.NPM.UCS
         /// </summary>
         public IEnumerable<ManagedObject> GetPsusByDn(string dn)
         {
-            var psuClassID = UCSClasses.equipmentPsu; 
-            IEnumerable<ManagedObject> psu_objects = QueryByClass(psuClassID);
-            var filteredPsus = GetObjectsByDN(psu_objects, dn);
-
-            return filteredPsus;
+            return GetObjectsByDN(QueryByClass(UCSClasses.equipmentPsu), dn);
         }
 
         public IEnumerable<ManagedObject> GetFansByDn(string dn)
         {
-            var fanClassID = UCSClasses.equipmentFan;
-            var fans = QueryByClass(fanClassID);
-            var filteredFans = GetObjectsByDN(fans, dn);
-
-            return filteredFans;
+            return GetObjectsByDN(QueryByClass(UCSClasses.equipmentFan), dn);
         }
 
         public IEnumerable<ManagedObject> GetFabricChassisEp()
         {
-            var fep = QueryByClass("fabricChassisEp");
-            return fep;
+            return QueryByClass("fabricChassisEp");
         }
 
         /// <summary>
@@ -125,8 +105,7 @@ namespace ValteMex.NPM.UCS
         /// </summary>
         public static IEnumerable<ManagedObject> GetObjectsByDN(IEnumerable<ManagedObject> items, string dn)
         {
-            var filtered = items.Where(i => IsDescendantDN(i.DistinguishedName, dn)).ToList();
-            return filtered;
+            return items.Where(i => IsDescendantDN(i.DistinguishedName, dn)).ToList();
         }
 
         /// <summary>
