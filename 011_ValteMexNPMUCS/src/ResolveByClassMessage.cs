@@ -34,10 +34,10 @@ namespace ValteMex.NPM.UCS
         /// </summary>
         protected override XElement GetMessage()
         {
-            IEnumerable<XElement> dnElts = from name in _names select new XElement("classId", new XAttribute("value", name));
+            IEnumerable<XElement> classIdElts = from name in _names select new XElement("classId", new XAttribute("value", name));
 
             return new XElement("configResolveClasses",
-                new XAttribute("inHierarchical", Hierarchical), new XElement("inIds", dnElts));
+                new XAttribute("inHierarchical", Hierarchical), new XElement("inIds", classIdElts));
         }
     }
 }
