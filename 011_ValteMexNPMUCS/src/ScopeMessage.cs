@@ -10,17 +10,17 @@ namespace ValteMex.NPM.UCS
     /// </summary>
     public class ScopeMessage : UcsMessage
     {
-        private readonly string _distringuishedName;
+        private readonly string _distinguishedName;
         private readonly string _classId;
 
-        public ScopeMessage(string distringuishedName, string classId)
-            : this(distringuishedName, classId, false)
+        public ScopeMessage(string distinguishedName, string classId)
+            : this(distinguishedName, classId, false)
         {
         }
 
-        public ScopeMessage(string distringuishedName, string classId, bool hierarchical)
+        public ScopeMessage(string distinguishedName, string classId, bool hierarchical)
         {
-            _distringuishedName = distringuishedName;
+            _distinguishedName = distinguishedName;
             _classId = classId;
             Hierarchical = hierarchical;
         }
@@ -33,8 +33,8 @@ namespace ValteMex.NPM.UCS
         {
             yield return new XAttribute("inHierarchical", Hierarchical);
 
-            if(!String.IsNullOrEmpty(_distringuishedName)){
-                yield return new XAttribute("dn",_distringuishedName);
+            if(!String.IsNullOrEmpty(_distinguishedName)){
+                yield return new XAttribute("dn",_distinguishedName);
             }
 
             if(!String.IsNullOrEmpty(_classId)){
