@@ -9,10 +9,10 @@ namespace ValteMex.NPM.UCS
     {
         public string Response;
 
-        public UCSInvalidMessageException(string message, string e)
+        public UCSInvalidMessageException(string message, string response)
             : base(message)
         {
-            Response = e;
+            Response = response;
         }
     }
 }
