@@ -413,7 +413,7 @@ namespace ValteMex.Orion.Topology.Common.Helpers
                 }
                 catch (SocketException ex)
                 {
-                    log.Warn(string.Format("Can't get IP address for hostname {0}", (object)hostName), (Exception)ex);
+                    log.Warn(string.Format("Can't get IP address for hostname {0}", hostName), ex);
                 }
             }
             return list;
