@@ -190,11 +190,11 @@ namespace ValteMex.Orion.Topology.Common.Helpers
             return ((uint)addrBytes[0] << 24) + ((uint)addrBytes[1] << 16) + ((uint)addrBytes[2] << 8) + addrBytes[3];
         }
 
-        internal static IPAddress UintToIPv4(uint ipPtr)
+        internal static IPAddress UintToIPv4(uint ip)
         {
             // GetBytes uses host byte order; reversing assumes little-endian, as on the platforms
             // .NET Framework runs on.
-            byte[] intToByte = BitConverter.GetBytes(ipPtr);
+            byte[] intToByte = BitConverter.GetBytes(ip);
             return new IPAddress(new[] { intToByte[3], intToByte[2], intToByte[1], intToByte[0] });
         }
 

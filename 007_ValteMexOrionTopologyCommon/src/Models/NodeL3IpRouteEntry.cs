@@ -47,11 +47,11 @@ namespace ValteMex.Orion.Topology.Common.Models
                 // Null strings hash as 0, matching Equals, which treats two nulls as equal.
                 int hashIpRouteDest = entry.IpRouteDest == null ? 0 : entry.IpRouteDest.GetHashCode();
                 int hashIpRouteIfIndex = entry.IpRouteIfIndex.GetHashCode();
-                int hashipRouteType = entry.IpRouteType.GetHashCode();
+                int hashIpRouteType = entry.IpRouteType.GetHashCode();
                 int hashIpRouteMask = entry.IpRouteMask == null ? 0 : entry.IpRouteMask.GetHashCode();
                 int hashIpRouteNextHop = entry.IpRouteNextHop == null ? 0 : entry.IpRouteNextHop.GetHashCode();
 
-                return hashIpRouteDest ^ hashIpRouteIfIndex ^ hashipRouteType ^ hashIpRouteMask ^ hashIpRouteNextHop;
+                return hashIpRouteDest ^ hashIpRouteIfIndex ^ hashIpRouteType ^ hashIpRouteMask ^ hashIpRouteNextHop;
             }
         }
     }
