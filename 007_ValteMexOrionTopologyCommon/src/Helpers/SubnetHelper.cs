@@ -256,8 +256,7 @@ namespace ValteMex.Orion.Topology.Common.Helpers
             if (subnet == null)
                 throw new ArgumentNullException("subnet");
 
-            int ipConunt = GetIPCount(subnet.SubnetMask);
-            return ipConunt >= 2000;
+            return GetIPCount(subnet.SubnetMask) >= 2000;
         }
 
         /// <summary>
