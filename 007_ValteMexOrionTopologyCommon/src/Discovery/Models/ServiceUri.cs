@@ -3,7 +3,7 @@ using System.Runtime.Serialization;
 namespace ValteMex.Orion.Topology.Common.Discovery.Models
 {
     /// <summary>
-    /// Contract name differs from the class name casing, so the wire name stays "ServiceUri"
+    /// The contract name is set explicitly, so the wire name stays "ServiceUri"
     /// whatever the class is called.
     /// </summary>
     [DataContract(Name="ServiceUri", Namespace="http://www.valtemex.com/NTM/DataContract/2012/03")]
