@@ -57,19 +57,19 @@ namespace ValteMex.MSP.Topology.Adapter.Driver
 
             if (config.Credentials != null)
             {
-                foreach (var ran in config.Credentials.Where(x => x != null))
+                foreach (var credential in config.Credentials.Where(x => x != null))
                 {
-                    _plan.Register(ran);
+                    _plan.Register(credential);
                 }
             }
             
             if (config.Ips != null)
             {
-                foreach (var ran in config.Ips.Where(x => x != null))
+                foreach (var ip in config.Ips.Where(x => x != null))
                 {
                     // IPAddress.Parse throws a FormatException on any entry that is not a valid
                     // address, which aborts the whole construction.
-                    _plan.Register(IPAddress.Parse(ran));
+                    _plan.Register(IPAddress.Parse(ip));
                 }
             }
 

@@ -43,9 +43,9 @@ namespace ValteMex.MSP.Topology.Adapter.Driver
         /// <summary>
         /// Stores the caller's list itself, so later changes to that list show up in the plan.
         /// </summary>
-        public TopologyPlan SetDoNotScanIPs(List<string> ExcludeIps)
+        public TopologyPlan SetDoNotScanIPs(List<string> excludeIps)
         {
-            Config.DiscoveryPhaseConfiguration.DoNotScanIPs = ExcludeIps;
+            Config.DiscoveryPhaseConfiguration.DoNotScanIPs = excludeIps;
 
             return this;
         }
@@ -160,9 +160,9 @@ namespace ValteMex.MSP.Topology.Adapter.Driver
             return this;
         }
 
-        public TopologyPlan SetIgnoreIcmpOnly(bool ignoreicmponly)
+        public TopologyPlan SetIgnoreIcmpOnly(bool ignoreIcmpOnly)
         {
-            Config.DiscoveryPhaseConfiguration.DisableICMP = ignoreicmponly;
+            Config.DiscoveryPhaseConfiguration.DisableICMP = ignoreIcmpOnly;
 
             return this;
         }
@@ -230,14 +230,14 @@ namespace ValteMex.MSP.Topology.Adapter.Driver
             {
                 uint valuetoset = cidr >= 8 ? (uint)8 : cidr;
 
-                byte totest = 0;
+                byte octet = 0;
                 while (valuetoset-- > 0)
                 {
                     // Shifts the existing bits right and sets the top bit, so n passes leave the n
                     // high bits set (3 passes give 0xE0).
-                    totest = (byte)(0x80 | totest >> 1);
+                    octet = (byte)(0x80 | octet >> 1);
                 }
-                mask[index] = totest;
+                mask[index] = octet;
                 // A partial octet is always the last one; stopping here also keeps index within
                 // the four bytes when cidr reaches 32.
                 if (cidr < 8)

@@ -65,7 +65,7 @@ namespace ValteMex.MSP.Topology.Adapter.Utility
 
         public static DiscoveredConnection Export(this TopologyConnection entry)
         {
-            var cross = new DiscoveredConnection
+            var connection = new DiscoveredConnection
             {
                 Id = entry.Id,
                 ConnectionType = entry.ConnectionType,
@@ -84,14 +84,14 @@ namespace ValteMex.MSP.Topology.Adapter.Utility
             // empty subnet.
             if (entry.BaseSubnet != null)
             {
-                cross.BaseSubnet = new Subnet
+                connection.BaseSubnet = new Subnet
                 {
                     Address = entry.BaseSubnet.SubnetIP,
                     CIDR = TopologyPlan.MaskToCidr(entry.BaseSubnet.SubnetMask)
                 };
             }
 
-            return cross;
+            return connection;
         }
 
         /// <summary>

@@ -21,8 +21,8 @@ namespace ValteMex.MSP.Topology.Adapter.Utility
         /// </summary>
         private static void PokeConfigValue(string fieldName, string value)
         {
-            var scanner = typeof(ConfigsLocationHolder).GetField(fieldName, BindingFlags.Static | BindingFlags.Public | BindingFlags.NonPublic);
-            scanner.SetValue(null, value);
+            var field = typeof(ConfigsLocationHolder).GetField(fieldName, BindingFlags.Static | BindingFlags.Public | BindingFlags.NonPublic);
+            field.SetValue(null, value);
         }
 
         private static void WriteResource(string id, string path)
@@ -31,10 +31,10 @@ namespace ValteMex.MSP.Topology.Adapter.Utility
             // Resource names take the form of the assembly's root namespace plus the file name, so
             // Roles.cfg is read as ValteMex.MSP.Topology.Adapter.Roles.cfg.
             var resource = $"ValteMex.MSP.Topology.Adapter.{id}";
-            using (var rda = assembly.GetManifestResourceStream(resource))
-            using (var sw = new StreamReader(rda))
+            using (var stream = assembly.GetManifestResourceStream(resource))
+            using (var reader = new StreamReader(stream))
             {
-                var content = sw.ReadToEnd();
+                var content = reader.ReadToEnd();
                 File.WriteAllText(path, content);
             }
         }
