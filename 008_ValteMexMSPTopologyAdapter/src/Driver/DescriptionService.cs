@@ -87,7 +87,7 @@ namespace ValteMex.MSP.Topology.Adapter.Driver
                 // The plan is serialized afresh on every read, so changes to it show up in each
                 // new description.
                 var config = SerializationHelper.ToXmlString(_plan.Config);
-                var desc = new JobDescription
+                return new JobDescription
                 {
                     TypeName = typeof(FullTopologyJob).AssemblyQualifiedName,
                     JobNamespace = "ValteMex.NTM.BusinessLayer.Jobs",
@@ -95,8 +95,6 @@ namespace ValteMex.MSP.Topology.Adapter.Driver
                     ResultTTL = System.TimeSpan.FromMinutes(10),
                     TargetNode = new HostAddress("127.0.0.1", AddressType.IPV4)
                 };
-                
-                return desc;
             }
         }
     }

@@ -228,7 +228,7 @@ namespace ValteMex.MSP.Topology.Adapter.Driver
             var index = 0;
             while (cidr > 0)
             {
-                uint valuetoset = cidr >= 8 ? (uint)8 : cidr;
+                uint valuetoset = cidr >= 8 ? 8 : cidr;
 
                 byte octet = 0;
                 while (valuetoset-- > 0)

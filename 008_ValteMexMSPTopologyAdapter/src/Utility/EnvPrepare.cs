@@ -34,8 +34,7 @@ namespace ValteMex.MSP.Topology.Adapter.Utility
             using (var stream = assembly.GetManifestResourceStream(resource))
             using (var reader = new StreamReader(stream))
             {
-                var content = reader.ReadToEnd();
-                File.WriteAllText(path, content);
+                File.WriteAllText(path, reader.ReadToEnd());
             }
         }
         
