@@ -190,11 +190,11 @@ namespace ValteMex.Orion.Topology.Common.Helpers
             return ((uint)addrBytes[0] << 24) + ((uint)addrBytes[1] << 16) + ((uint)addrBytes[2] << 8) + addrBytes[3];
         }
 
-        internal static IPAddress UintToIPv4(uint ipPtr)
+        internal static IPAddress UintToIPv4(uint ip)
         {
             // GetBytes uses host byte order; reversing assumes little-endian, as on the platforms
             // .NET Framework runs on.
-            byte[] intToByte = BitConverter.GetBytes(ipPtr);
+            byte[] intToByte = BitConverter.GetBytes(ip);
             return new IPAddress(new[] { intToByte[3], intToByte[2], intToByte[1], intToByte[0] });
         }
 
@@ -256,8 +256,7 @@ namespace ValteMex.Orion.Topology.Common.Helpers
             if (subnet == null)
                 throw new ArgumentNullException("subnet");
 
-            int ipConunt = GetIPCount(subnet.SubnetMask);
-            return ipConunt >= 2000;
+            return GetIPCount(subnet.SubnetMask) >= 2000;
         }
 
         /// <summary>
@@ -413,7 +412,7 @@ namespace ValteMex.Orion.Topology.Common.Helpers
                 }
                 catch (SocketException ex)
                 {
-                    log.Warn(string.Format("Can't get IP address for hostname {0}", (object)hostName), (Exception)ex);
+                    log.Warn(string.Format("Can't get IP address for hostname {0}", hostName), ex);
                 }
             }
             return list;

@@ -57,19 +57,19 @@ namespace ValteMex.MSP.Topology.Adapter.Driver
 
             if (config.Credentials != null)
             {
-                foreach (var ran in config.Credentials.Where(x => x != null))
+                foreach (var credential in config.Credentials.Where(x => x != null))
                 {
-                    _plan.Register(ran);
+                    _plan.Register(credential);
                 }
             }
             
             if (config.Ips != null)
             {
-                foreach (var ran in config.Ips.Where(x => x != null))
+                foreach (var ip in config.Ips.Where(x => x != null))
                 {
                     // IPAddress.Parse throws a FormatException on any entry that is not a valid
                     // address, which aborts the whole construction.
-                    _plan.Register(IPAddress.Parse(ran));
+                    _plan.Register(IPAddress.Parse(ip));
                 }
             }
 
@@ -87,7 +87,7 @@ namespace ValteMex.MSP.Topology.Adapter.Driver
                 // The plan is serialized afresh on every read, so changes to it show up in each
                 // new description.
                 var config = SerializationHelper.ToXmlString(_plan.Config);
-                var desc = new JobDescription
+                return new JobDescription
                 {
                     TypeName = typeof(FullTopologyJob).AssemblyQualifiedName,
                     JobNamespace = "ValteMex.NTM.BusinessLayer.Jobs",
@@ -95,8 +95,6 @@ namespace ValteMex.MSP.Topology.Adapter.Driver
                     ResultTTL = System.TimeSpan.FromMinutes(10),
                     TargetNode = new HostAddress("127.0.0.1", AddressType.IPV4)
                 };
-                
-                return desc;
             }
         }
     }
