@@ -34,7 +34,7 @@ namespace ValteMex.VIM.VMware.Util.VMwareService
             HttpWebResponse response;
 
             var result = new List<VmwareServiceVersion>();
-            string serviceXmlUri, casingVersionServiceXmlUri;
+            string serviceXmlUri, serviceWsdlUri;
 
             // '/sdk' must exist. Rest of sdkUri is preserved, only trailing relative path is omited
             int sdkEndIndex = sdkUri.IndexOf("/sdk", StringComparison.InvariantCultureIgnoreCase);
@@ -45,7 +45,7 @@ namespace ValteMex.VIM.VMware.Util.VMwareService
                 return result;
             }
             serviceXmlUri = sdkUri.Substring(0, sdkEndIndex + 4) +  "/vimServiceVersions.xml";
-            casingVersionServiceXmlUri = sdkUri.Substring(0, sdkEndIndex + 4) + "/vimService?wsdl";
+            serviceWsdlUri = sdkUri.Substring(0, sdkEndIndex + 4) + "/vimService?wsdl";
 
             // The WSDL is fetched only when reading the versions file threw. A file that loads but
             // has no matching node still leaves the result empty and skips the fallback.
@@ -88,7 +88,7 @@ namespace ValteMex.VIM.VMware.Util.VMwareService
                 {
                     // This is the fallback probe. Its failures are logged and swallowed, so
                     // GetSupportedVersions never throws for network or parse errors.
-                    request = CreateWebRequest(casingVersionServiceXmlUri);
+                    request = CreateWebRequest(serviceWsdlUri);
                     response = (HttpWebResponse)request.GetResponse();
 
                     using (var reader = new System.IO.StreamReader(response.GetResponseStream(), Encoding.ASCII))
@@ -116,11 +116,11 @@ namespace ValteMex.VIM.VMware.Util.VMwareService
         /// </summary>
         private static XmlNode GetChildNode(XmlNode node, string name)
         {
-            foreach (XmlNode node2 in node.ChildNodes)
+            foreach (XmlNode childNode in node.ChildNodes)
             {
-                if (node2.Name == name)
+                if (childNode.Name == name)
                 {
-                    return node2;
+                    return childNode;
                 }
             }
             return null;
