@@ -46,7 +46,7 @@ namespace ValteMex.VIM.VMware.Util
         {
             // Source property names match case-insensitively; a duplicate name in
             // sourceObject.Properties makes ToDictionary throw.
-            Dictionary<string, object> properties = sourceObject.Properties.ToDictionary(q => q.Property, q => (object)q.Value, StringComparer.OrdinalIgnoreCase);
+            Dictionary<string, object> properties = sourceObject.Properties.ToDictionary(q => q.Property, q => q.Value, StringComparer.OrdinalIgnoreCase);
             // Counter names match case-sensitively here, unlike property names, and several
             // samples of one counter are grouped in arrival order.
             Dictionary<string, VMwarePerformanceCounterValueCollection> performanceCounterValues = new Dictionary<string, VMwarePerformanceCounterValueCollection>();
