@@ -62,8 +62,8 @@ namespace ValteMex.VIM.VMware.Util
                 }
             }
 
-            var vmType = destinationObject.GetType();
-            foreach (var pi in vmType.GetProperties())
+            var destinationType = destinationObject.GetType();
+            foreach (var pi in destinationType.GetProperties())
             {
                 var attribute = (PropertyName)pi.GetCustomAttributes(typeof(PropertyName), true).FirstOrDefault();
                 if (attribute == null)
