@@ -16,7 +16,7 @@ namespace ValteMex.VIM.VMware.Util.VMwareService
         public TManagedObjectReference ServiceRef { get; protected set; }
         public ConnectionState State { get; protected set; }
 
-        public VMwareConnectionBase<TManagedObjectReference, TVimService>.ConnectStubDelegate ConnectStub;
+        public ConnectStubDelegate ConnectStub;
 
         public abstract CookieCollection GetCookieCollection();
 
