@@ -89,14 +89,12 @@ namespace ValteMex.VIM.Contract
             {
                 ads.ConfigurationFile = configName;
             }
-            string assemblyDisplayName = string.Format("domain-{0}", type.FullName);
+            string domainName = string.Format("domain-{0}", type.FullName);
 
             // The new domain reuses the host's evidence.
             Evidence e = new Evidence(AppDomain.CurrentDomain.Evidence);
 
-            AppDomain sandboxDomain = AppDomain.CreateDomain(assemblyDisplayName, e, ads);
-            
-            return sandboxDomain;
+            return AppDomain.CreateDomain(domainName, e, ads);
         }
 
         public static List<string> GetAssemblyNames(string searchPattern)
