@@ -240,8 +240,7 @@ namespace ValteMex.VIM.Contract
         {
             try
             {
-                string name = Path.GetFullPath(assemblyName);
-                assembly = Assembly.LoadFrom(name);
+                assembly = Assembly.LoadFrom(Path.GetFullPath(assemblyName));
                 return true;
             }
             catch

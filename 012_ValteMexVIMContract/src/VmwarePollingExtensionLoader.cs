@@ -113,9 +113,7 @@ namespace ValteMex.VIM.Contract
 
                try
                {
-                   VmwarePollingExtensionResult result = extension.Value.Poll(context);
-
-                   results.Add(result);
+                   results.Add(extension.Value.Poll(context));
                }
                catch (Exception ex)
                {
