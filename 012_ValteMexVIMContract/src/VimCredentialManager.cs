@@ -173,15 +173,13 @@ namespace ValteMex.VIM.Contract
 
         private DataAccessModels.Credential ConvertFromSharedCredentials(UsernamePasswordCredential credential)
         {
-            DataAccessModels.Credential dalCredential = new DataAccessModels.Credential
+            return new DataAccessModels.Credential
             {
-                ID = (Int64)(credential.ID.HasValue ? credential.ID.Value : 0),
+                ID = credential.ID.HasValue ? credential.ID.Value : 0,
                 Description = credential.Description,
                 Username = credential.Username,
                 Password = credential.Password
             };
-
-            return dalCredential;
         }
 
         private List<DataAccessModels.Credential> ConvertFromSharedCredentials(IEnumerable<UsernamePasswordCredential> sharedCredentials)
